@@ -65,6 +65,8 @@ Public Class ClassExcel03RefreshString
             Value = mValue
             TOPIC_ID = mTOPIC_ID
             SqlType = eGetDataType(Trim("" & mType)).ToString
+            Key = mKey
+            Frequency = mFrequency
         End Sub
 
         ''' <summary>
@@ -297,7 +299,7 @@ Public Class ClassExcel03RefreshString
             & "" & MycCOID & yfCOIDString & "###" & vbNewLine _
             & "" & MycDateDescending & IIf(eDateDescending, "Y", "N") & "###" & vbNewLine _
             & "" & MycUseLastDate & IIf(eUseLastDate, "Y", "N") & "###" & vbNewLine _
-            & "" & MycAdvancedDateOption & IIf(eUseLastDate, "Y", "N") & "###" & vbNewLine _
+            & "" & MycAdvancedDateOption & IIf(eAdvancedDateOption, "Y", "N") & "###" & vbNewLine _
             & "" & MycLastDateArray & mFieldLastDateString & "###" & vbNewLine _
             & "" & MycAdvanceFilter & Trim(eAdvanceFilter) & "###" & vbNewLine _
             & "" & MycCompanyList & IIf(Trim("" & eCompanyList) = "", "", eCompanyList) & "###" & vbNewLine _
