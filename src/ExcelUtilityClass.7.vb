@@ -412,9 +412,9 @@ Partial Public Class ExcelUtilityClass
                         ' parameters matches no case, so it does not run.
                         Select Case ay
                             Case 0
-                                objExcel.Run(aSplitMacro(i).ToString)
-                            Case 1
                                 objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""))
+                            Case 1
+                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""))
                             Case 2
                                 objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""), Replace(aTempParaList(2), Chr(34), ""))
                             Case 3
