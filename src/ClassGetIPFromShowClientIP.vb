@@ -17,7 +17,7 @@ Public Class ClassGetIPFromShowClientIP
     Public Sub New()
     End Sub
     Public Sub New(ByRef objWebReques As System.Net.WebRequest)
-
+        WebURL = objWebReques.RequestUri.AbsoluteUri
     End Sub
     Public Sub New(strWebReques As String)
         WebURL = strWebReques
