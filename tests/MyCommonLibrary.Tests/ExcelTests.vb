@@ -22,8 +22,9 @@ Public Class ExcelTests
         Sales.Columns.Add("Sales---Q1", GetType(Double))
         Sales.Columns.Add("Sales---Q2", GetType(Double))
         Sales.Columns.Add("Cost---Q1", GetType(Double))
-        Sales.Rows.Add("Acme", 1234567.5, 0, DBNull.Value)
-        Sales.Rows.Add("Bolt", 2, 3.25, 4)
+        Sales.Columns.Add("Day")
+        Sales.Rows.Add("Acme", 1234567.5, 0, DBNull.Value, "2024/01/05")
+        Sales.Rows.Add("Bolt", 2, 3.25, 4, "5 Jan 2024")
     End Function
 
     Private Function Cells(ByVal mAddress As String) As Object()
@@ -67,12 +68,13 @@ Public Class ExcelTests
         mUtility.mMergerHeaderMode = True
         mUtility.ExportToExcel(Sales)
         Assert.Equal({"XX_JALVITRO1"}, mUtility.GetRanges())
-        Assert.Equal("$B$2:$E$5", mApp.Range("XX_JALVITRO1").Address)
+        Assert.Equal("$B$2:$F$5", mApp.Range("XX_JALVITRO1").Address)
         Assert.Equal({Nothing, "Sales", Nothing, "Cost", "Name", "Q1", "Q2", "Q1", "Acme", "1,234,567.5", "0", Nothing, "Bolt", "2", "3.25", "4"}, Cells("B2:E5"))
+        Assert.Equal({"Day", "2024/01/05", "'5 Jan 2024"}, Cells("F3:F5"))
         Assert.True(mApp.Range("C2:D2").MergeCells)
         Assert.False(mApp.Range("B2:C2").MergeCells)
         Assert.Equal("note", mUtility.GetComment("XX_JALVITRO1"))
-        mApp.Range("G2").Select()
+        mApp.Range("H2").Select()
         mUtility.ExportToExcel(Sales)
         Assert.Equal({"XX_JALVITRO1", "XX_JALVITRO2"}, mUtility.GetRanges())
     End Sub
@@ -103,7 +105,7 @@ Public Class ExcelTests
         mApp.RunCalls.Clear()
         mApp.Range("A1:B2").Name = "Report"
         mUtility.ExportToExcel(mGrid, "Report", "", "One(1)|||Two(1,2)")
-        Assert.Equal("$A$1:$D$4", mApp.Range("Report").Address)
+        Assert.Equal("$A$1:$E$4", mApp.Range("Report").Address)
         Assert.Equal({Nothing, "Sales", "Sales", "Cost", "Name", "Q1", "Q2", "Q1", "Acme", "1,234,567.5", "0", Nothing}, Cells("A1:D3"))
         Assert.Equal({"One ", "1"}, mApp.RunCalls(0))
         Assert.Equal({"Two ", "1", "2"}, mApp.RunCalls(1))
