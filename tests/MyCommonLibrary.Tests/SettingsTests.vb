@@ -21,12 +21,15 @@ Public Class SettingsTests
             Assert.Equal("db2", ClassConfiguration.ReadApplicationSetting("Server"))
         Finally
             Environment.CurrentDirectory = mCurrent
+            Directory.Delete(mFolder, True)
         End Try
     End Sub
 
     <Fact>
     Public Sub ProgramSettingsAreReadAndWrittenBesideTheProgram()
-        Assert.Equal({"red,db1", "True,True,False", "blue,db2"}, RunEntry(CopyOfFolder(), "config"))
+        Dim mFolder As String = CopyOfFolder()
+        Assert.Equal({"red,db1", "True,True,False", "blue,db2"}, RunEntry(mFolder, "config"))
+        Directory.Delete(mFolder, True)
     End Sub
 
     <Fact>
