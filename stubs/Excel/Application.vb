@@ -118,6 +118,7 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Workbook
         Public Sheets As New Sheets(Me)
+        ' Kept in alphabetical order, case ignored, as Excel lists them.
         Public Names As New List(Of Name)
         Friend ActiveSheet As Worksheet
 

@@ -128,6 +128,7 @@ Namespace Microsoft.Office.Interop.Excel
             Set(ByVal aName As String)
                 mSheet.Book.Names.RemoveAll(Function(n) String.Equals(n.Name, aName, StringComparison.OrdinalIgnoreCase))
                 mSheet.Book.Names.Add(New Name With {.Name = aName, .RefersToRange = Me})
+                mSheet.Book.Names.Sort(Function(a, b) String.Compare(a.Name, b.Name, StringComparison.OrdinalIgnoreCase))
             End Set
         End Property
 
@@ -195,8 +196,10 @@ Namespace Microsoft.Office.Interop.Excel
             Return mValue
         End Function
 
-        ' An empty text empties the cell, as in Excel.
+        ' An empty text empties the cell, as in Excel. A leading apostrophe marks text and is not
+        ' kept.
         Private Sub SetCell(ByVal r As Integer, ByVal c As Integer, ByVal aValue As Object)
+            If TypeOf aValue Is String AndAlso CStr(aValue).StartsWith("'") Then aValue = CStr(aValue).Substring(1)
             If aValue Is Nothing OrElse (TypeOf aValue Is String AndAlso CStr(aValue) = "") Then
                 mSheet.Values.Remove(Tuple.Create(r, c))
             Else

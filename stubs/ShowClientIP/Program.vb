@@ -9,25 +9,39 @@ Imports System.IO
 Imports System.Text
 
 Module Program
+    Private mExpected As String = Nothing
+
     Sub Main(ByVal args As String())
         Dim mListener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
-        Dim mExpected As String = Nothing
         If args.Length >= 3 Then
             mExpected = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(args(1) & ":" & args(2)))
         End If
         mListener.Start()
         Do
-            ' A client that closes its connection early ends only its own request.
-            Try
-                Using mClient As TcpClient = mListener.AcceptTcpClient()
-                    Dim mStream As NetworkStream = mClient.GetStream()
-                    Dim mReader As New StreamReader(mStream, Encoding.ASCII)
+            Dim mClient As TcpClient = mListener.AcceptTcpClient()
+            Dim mThread As New Threading.Thread(Sub() Serve(mClient))
+            mThread.IsBackground = True
+            mThread.Start()
+        Loop
+    End Sub
+
+    ' Answers the requests of one connection one after another, as HTTP/1.1 keeps it open, until
+    ' the client closes it. A client that closes its connection early ends only that connection.
+    Private Sub Serve(ByVal mClient As TcpClient)
+        Try
+            Using mClient
+                Dim mStream As NetworkStream = mClient.GetStream()
+                Dim mReader As New StreamReader(mStream, Encoding.ASCII)
+                Dim mLine As String = mReader.ReadLine()
+                Do While mLine IsNot Nothing
                     Dim mAuthorized As Boolean = mExpected Is Nothing
-                    Dim mLine As String = mReader.ReadLine()
+                    Dim mClose As Boolean = mLine.EndsWith("HTTP/1.0")
+                    mLine = mReader.ReadLine()
                     Do While Not String.IsNullOrEmpty(mLine)
                         If mLine.StartsWith("Proxy-Authorization:", StringComparison.OrdinalIgnoreCase) Then
                             mAuthorized = mAuthorized Or mLine.Substring(20).Trim() = mExpected
                         End If
+                        mClose = mClose Or mLine.EndsWith("Connection: close", StringComparison.OrdinalIgnoreCase)
                         mLine = mReader.ReadLine()
                     Loop
                     Dim mBody As String = CType(mClient.Client.RemoteEndPoint, IPEndPoint).Address.ToString()
@@ -36,11 +50,14 @@ Module Program
                         mBody = ""
                         mHead = "HTTP/1.1 407 Proxy Authentication Required" & vbCrLf & "Proxy-Authenticate: Basic realm=""ShowClientIP"""
                     End If
-                    Dim mBytes As Byte() = Encoding.UTF8.GetBytes(mHead & vbCrLf & "Content-Length: " & Encoding.UTF8.GetByteCount(mBody) & vbCrLf & "Connection: close" & vbCrLf & vbCrLf & mBody)
+                    If mClose Then mHead = mHead & vbCrLf & "Connection: close"
+                    Dim mBytes As Byte() = Encoding.UTF8.GetBytes(mHead & vbCrLf & "Content-Length: " & Encoding.UTF8.GetByteCount(mBody) & vbCrLf & vbCrLf & mBody)
                     mStream.Write(mBytes, 0, mBytes.Length)
-                End Using
-            Catch ex As IOException
-            End Try
-        Loop
+                    If mClose Then Exit Do
+                    mLine = mReader.ReadLine()
+                Loop
+            End Using
+        Catch ex As IOException
+        End Try
     End Sub
 End Module

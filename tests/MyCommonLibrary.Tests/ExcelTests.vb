@@ -70,7 +70,7 @@ Public Class ExcelTests
         Assert.Equal({"XX_JALVITRO1"}, mUtility.GetRanges())
         Assert.Equal("$B$2:$F$5", mApp.Range("XX_JALVITRO1").Address)
         Assert.Equal({Nothing, "Sales", Nothing, "Cost", "Name", "Q1", "Q2", "Q1", "Acme", "1,234,567.5", "0", Nothing, "Bolt", "2", "3.25", "4"}, Cells("B2:E5"))
-        Assert.Equal({"Day", "2024/01/05", "'5 Jan 2024"}, Cells("F3:F5"))
+        Assert.Equal({"Day", "2024/01/05", "5 Jan 2024"}, Cells("F3:F5"))
         Assert.True(mApp.Range("C2:D2").MergeCells)
         Assert.False(mApp.Range("B2:C2").MergeCells)
         Assert.Equal("note", mUtility.GetComment("XX_JALVITRO1"))
@@ -87,7 +87,7 @@ Public Class ExcelTests
         Assert.Equal(2, mApp.ActiveWorkbook.Sheets.Count)
         Assert.Equal("Sheet2", mApp.ActiveWorkbook.Sheets(2).Name)
         Assert.Equal("Sheet2", mUtility.GetActiveSheetName())
-        Assert.Equal({"'Acme"}, Cells("A1"))
+        Assert.Equal("Acme", mUtility.GetSingleCompanyID("XX_JALVITRO1", "A1"))
         Assert.Equal({"Sales", "Sales", "Cost", "Q1", "Q2", "Q1", "1,234,567.5", "0", Nothing}, Cells("A2:C4"))
         Assert.Equal({"Fmt ", "1", "b"}, mApp.RunCalls.Single())
     End Sub
@@ -160,7 +160,9 @@ Public Class ExcelTests
         mApp.Range("A1").Name = "Sheet1"
         Put("B2", "ID7")
         mApp.Range("B2").AddComment(Text:="hello")
-        Assert.Equal({"Data"}, mUtility.GetRanges())
+        mApp.Range("D1").Name = "Totals"
+        mApp.Range("E1").Name = "Prices"
+        Assert.Equal({"Data", "Prices", "Totals"}, mUtility.GetRanges())
         Assert.True(mUtility.CheckRangeExist("Data"))
         Assert.False(mUtility.CheckRangeExist("Nope"))
         Assert.Equal("hello", mUtility.GetComment("Data"))
@@ -208,7 +210,7 @@ Public Class ExcelTests
         mApp.Range("C3").Select()
         Assert.True(mRefresh.WriteExcel(Sales))
         Assert.Equal(mRefresh.GetRefreshString(), mUtility.GetComment("XX_JALVITRO1"))
-        Assert.Equal({"'Acme"}, Cells("A1"))
+        Assert.Equal({"Acme"}, Cells("A1"))
         Assert.Equal({"Sales", "Q1", "1,234,567.5"}, Cells("C3:C5"))
         mRefresh.eCOID = "IW1"
         Answer(DialogResult.OK)

@@ -39,7 +39,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub MacAddressIsListedAndCheckedAgainstThisMachine()
-        Dim mMac As String = File.ReadAllText("/sys/class/net/eth0/address").Trim.ToUpper.Replace(":", "-")
+        Dim mMac As String = Directory.GetDirectories("/sys/class/net").Select(Function(d) File.ReadAllText(Path.Combine(d, "address")).Trim.ToUpper.Replace(":", "-")).First(Function(a) a.Trim("0"c, "-"c) <> "")
         Dim mLines As String() = RunEntry(Folder, "mac " & mMac & " 00-11-22-33-44-55 """"")
         Assert.Contains(" " & mMac & ";", mLines(0))
         Assert.Equal({"True,True,True", "False,False,False", "False,False,False"}, mLines.Skip(1))
