@@ -22,7 +22,7 @@ Public Class ClassDynamicObject
         For Each mPropertyInfo In Prop
             mString = mString & mPropertyInfo.Name & "#"
         Next
-        mString = IIf(mString.EndsWith(","), Mid(mString, 1, mString.Length - 1), mString)
+        mString = If(mString.EndsWith(","), Mid(mString, 1, mString.Length - 1), mString)
         Return mString
     End Function
     
@@ -38,7 +38,7 @@ Public Class ClassDynamicObject
         For Each mPropertyInfo In Prop
             mString = mString & (GetPropertyValue(mPropertyInfo.Name, mObject) & "#")
         Next
-        mString = IIf(mString.EndsWith(","), Mid(mString, 1, mString.Length - 1), mString)
+        mString = If(mString.EndsWith(","), Mid(mString, 1, mString.Length - 1), mString)
         Return mString
     End Function
     

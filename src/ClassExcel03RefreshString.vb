@@ -340,14 +340,14 @@ Public Class ClassExcel03RefreshString
                     ReDim Preserve vReturnArray(mmTopicCount)
                     ' A group is written only when the next one starts, since its values are still
                     ' being collected until then.
-                    If c > 0 Then
+                    If mTopicString <> "" Then
                         vReturnArray(mmTopicCount) = (len.ToString() & eFieldDelimeter & lastColumnKey.ToString() & _
                         eFieldDelimeter & mFieldString & eFieldDelimeter & _
                         IIf(Mid(mTopicString, 1, 1) = ",", Mid(mTopicString, 1, mTopicString.Length - 1), mTopicString))
 
-                        lastColumnKey = c
                         mmTopicCount = mmTopicCount + 1
                     End If
+                    lastColumnKey = c
 
                     mFieldString = objArr(c).TOPIC_ID
                     mTopicString = objArr(c).Value & ","
@@ -424,10 +424,11 @@ Public Class ClassExcel03RefreshString
 
 
         For c As Integer = 0 To objArr.Length - 1
+            If objArr(c) Is Nothing Then Continue For
             mText = objArr(c).Text
             ' The column is renamed to a unique name, so fields sharing a Text, or matching a key
             ' column name, can still be added.
-            eMColumn = New DataColumn(mText, eGetDataType(objArr(c).SqlType))
+            eMColumn = New DataColumn(mText, If(Type.GetType("" & objArr(c).SqlType), eGetDataType(objArr(c).SqlType)))
             eMColumn.Caption = eGetUniqueColumnName(eMTable, mText)
             eMColumn.ColumnName = eMColumn.Caption
             eMTable.Columns.Add(eMColumn)
@@ -514,11 +515,11 @@ Public Class ClassExcel03RefreshString
                 mColumn(0).Caption = mFieldName
                 mColumn(0).ColumnName = mFieldName
             Catch ee As Exception
-                ' When the row is missing, the column takes the previous name plus "_0". The
-                ' suffix is always 0 because count stays 0.
-                count = count
+                ' When the row is missing, the column takes the previous name plus "_" and count,
+                ' which starts at 0 and goes up by one after each such name.
                 mColumn(0).Caption = mFieldName & "_" & count
                 mColumn(0).ColumnName = mFieldName & "_" & count
+                count = count + 1
             End Try
         End If
         If mNoOfKey >= 2 Then
@@ -532,9 +533,9 @@ Public Class ClassExcel03RefreshString
                 mColumn(1).Caption = mFieldName
                 mColumn(1).ColumnName = mFieldName
             Catch ee As Exception
-                count = count
                 mColumn(1).Caption = mFieldName & "_" & count
                 mColumn(1).ColumnName = mFieldName & "_" & count
+                count = count + 1
             End Try
         End If
         If mNoOfKey >= 3 Then
@@ -550,6 +551,7 @@ Public Class ClassExcel03RefreshString
             Catch ee As Exception
                 mColumn(2).Caption = mFieldName & "_" & count
                 mColumn(2).ColumnName = mFieldName & "_" & count
+                count = count + 1
             End Try
         End If
         If mNoOfKey >= 4 Then
@@ -563,9 +565,9 @@ Public Class ClassExcel03RefreshString
                 mColumn(3).Caption = mFieldName
                 mColumn(3).ColumnName = mFieldName
             Catch ee As Exception
-                count = count
                 mColumn(3).Caption = mFieldName & "_" & count
                 mColumn(3).ColumnName = mFieldName & "_" & count
+                count = count + 1
             End Try
         End If
         If mNoOfKey >= 5 Then
@@ -579,9 +581,9 @@ Public Class ClassExcel03RefreshString
                 mColumn(4).Caption = mFieldName
                 mColumn(4).ColumnName = mFieldName
             Catch ee As Exception
-                count = count
                 mColumn(4).Caption = mFieldName & "_" & count
                 mColumn(4).ColumnName = mFieldName & "_" & count
+                count = count + 1
             End Try
         End If
         Return mHeader

@@ -40,7 +40,7 @@ Partial Public Class ExcelUtilityClass
             Dim mNewSheet = objExcel.ActiveWorkbook.Sheets.Add()
             mNewSheet.Move(After:=objExcel.Sheets(objExcel.Sheets.Count))
             mNewSheet.Activate()
-            If bCO_ID Then
+            If bCO_ID And mCOID.Length > 0 Then
                 mNewSheet.Range(mCOID).select()
                 SetCellPosition("")
             End If

@@ -144,8 +144,8 @@ Partial Public Class ExcelUtilityClass
                     CompanyID = ShtVal & ","
                     CID = ""
                 Else
-                    CompanyID = Trim(Mid(ShtVal, 1, lPos - 1)) & ","
-                    CID = Trim(Mid(ShtVal, lPos + 1)) & ","
+                    CompanyID = Replace(Trim(Mid(ShtVal, 1, lPos - 1)), ",", "") & ","
+                    CID = Replace(Trim(Mid(ShtVal, lPos + 1)), ",", "") & ","
                 End If
                 CName = CompanyID
             Else
@@ -154,7 +154,7 @@ Partial Public Class ExcelUtilityClass
 
                 iTotalRows = objExcel.Range(mRangeName).Columns.Count
                 Do While (i <= UBound(ShtVal, 2))
-                    CellValue = Trim(ShtVal(lastRows, i) & "")
+                    CellValue = Replace(Trim(ShtVal(lastRows, i) & ""), ",", "")
                     If CellValue <> "" Then
                         lPos = InStr(CellValue, " ")
 

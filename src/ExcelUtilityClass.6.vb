@@ -54,6 +54,7 @@ Partial Public Class ExcelUtilityClass
         ' ColumnNumber is written before the row is checked. On a False return it may already hold
         ' a column while RowNumber keeps the caller's value. Example: "AB" alone sets column 28,
         ' then fails because the empty row text is not numeric.
+        If mColumnName = "" Then Return False
         ColumnNumber = ConvertLetterToColumnNumber(mColumnName)
         If IsNumeric(mRowString) = False Then
             Return False

@@ -33,7 +33,7 @@ Partial Public Class ExcelUtilityClass
             vTemp = objExcel.ActiveWorkbook.Sheets.Add
             vTemp.Move(After:=objExcel.Sheets(objExcel.Sheets.Count))
             vTemp.Activate()
-            If bCO_ID = True Then
+            If bCO_ID = True And mCOID.Length > 0 Then
                 vTemp.Range(mCOID).select()
                 SetCellPosition("")
             End If

@@ -36,7 +36,7 @@ Public Class PreviousInstanceClass
         For Each process1 In allProcesses
             If process1.Id <> currentProcess.Id Then
                 'other process found, then check the executable name if they are equal
-                If System.Reflection.Assembly.GetEntryAssembly.Location.Replace("/", "\") = currentProcess.MainModule.FileName Then
+                If System.Reflection.Assembly.GetEntryAssembly.Location.Replace("/", "\") = process1.MainModule.FileName Then
                     'set handle to other(previous) process
                     prevHandle = process1.MainWindowHandle
                     'keep the previous process

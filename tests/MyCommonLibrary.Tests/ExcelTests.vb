@@ -90,6 +90,11 @@ Public Class ExcelTests
         Assert.Equal("Acme", mUtility.GetSingleCompanyID("XX_JALVITRO1", "A1"))
         Assert.Equal({"Sales", "Sales", "Cost", "Q1", "Q2", "Q1", "1,234,567.5", "0", Nothing}, Cells("A2:C4"))
         Assert.Equal({"Fmt ", "1", "b"}, mApp.RunCalls.Single())
+        ' With no identifier cell the table starts at A1 of the next new sheet.
+        mUtility.ExportToExcel(Sales.DefaultView.ToTable(False, "Name", "Day"))
+        Assert.Equal("Sheet3", mApp.Range("XX_JALVITRO2").Worksheet.Name)
+        Assert.Equal("$A$1:$B$3", mApp.Range("XX_JALVITRO2").Address)
+        Assert.Equal({"Name", "Day", "Acme", "2024/01/05", "Bolt", "5 Jan 2024"}, Cells("A1:B3"))
     End Sub
 
     <Fact>
@@ -109,6 +114,10 @@ Public Class ExcelTests
         Assert.Equal({Nothing, "Sales", "Sales", "Cost", "Name", "Q1", "Q2", "Q1", "Acme", "1,234,567.5", "0", Nothing}, Cells("A1:D3"))
         Assert.Equal({"One ", "1"}, mApp.RunCalls(0))
         Assert.Equal({"Two ", "1", "2"}, mApp.RunCalls(1))
+        mUtility.bNewSheet = True
+        mUtility.ExportToExcel(mGrid)
+        Assert.Equal("Sheet2", mApp.Range("XX_JALVITRO1").Worksheet.Name)
+        Assert.Equal("$A$1:$E$4", mApp.Range("XX_JALVITRO1").Address)
     End Sub
 
     <Fact>
@@ -123,6 +132,10 @@ Public Class ExcelTests
         mApp.Range("B2:C2").Name = "Across"
         Put("C2", "X1 Ex", Nothing, "Y2")
         Assert.Equal("X1,Y2,==>X1 Ex,Y2,==>Ex,,", mUtility.GetCompanyID("Across", "2"))
+        mApp.ActiveWorkbook.Sheets.Add()
+        mApp.Range("B2:C2").Name = "Commas"
+        Put("C2", "A01 Alpha Corp", "B02", "C03 Gamma, Inc")
+        Assert.Equal("A01,B02,C03,==>A01 Alpha Corp,B02,C03 Gamma Inc,==>Alpha Corp,,Gamma Inc,", mUtility.GetCompanyID("Commas", "2"))
     End Sub
 
     <Fact>
@@ -212,8 +225,10 @@ Public Class ExcelTests
         Assert.Equal(mRefresh.GetRefreshString(), mUtility.GetComment("XX_JALVITRO1"))
         Assert.Equal({"Acme"}, Cells("A1"))
         Assert.Equal({"Sales", "Q1", "1,234,567.5"}, Cells("C3:C5"))
-        mRefresh.eCOID = "IW1"
-        Answer(DialogResult.OK)
-        Assert.False(mRefresh.WriteExcel(Sales))
+        For Each mCell As String In {"IW1", "5B"}
+            mRefresh.eCOID = mCell
+            Answer(DialogResult.OK)
+            Assert.False(mRefresh.WriteExcel(Sales))
+        Next
     End Sub
 End Class

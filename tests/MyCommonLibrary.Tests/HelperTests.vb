@@ -23,6 +23,7 @@ Public Class HelperTests
         Assert.True(mExcel.CheckExcelColumnNumber("IV1"))
         Assert.False(mExcel.CheckExcelColumnNumber("IW1"))
         Assert.False(mExcel.CheckExcelColumnNumber("C"))
+        Assert.False(mExcel.CheckExcelColumnNumber("12"))
     End Sub
 
     <Fact>
@@ -82,6 +83,8 @@ Public Class HelperTests
         Assert.Equal(7, mDynamic.GetPropertyValue("Id", New Sample))
         Assert.Equal("Id#Name#", mDynamic.GetAllProperties(New Sample))
         Assert.Equal("7#x#", mDynamic.GetAllPropertyValues(New Sample))
+        Assert.Equal("", mDynamic.GetAllProperties(New Object))
+        Assert.Equal("", mDynamic.GetAllPropertyValues(New Object))
     End Sub
 
     <Fact>

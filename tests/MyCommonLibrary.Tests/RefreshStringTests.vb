@@ -21,7 +21,7 @@ Public Class RefreshStringTests
         Dim mLines As String() = Split(mRefresh.GetRefreshString(), vbNewLine)
         Assert.Equal({"tFormatSetting=0###", "tFormatExcel=1###", "tRankingField=###",
                       "tSearchString=3|||0|||T1|||AMT,QTY,###",
-                      "tFieldType=" & String.Concat(Enumerable.Repeat("System.String|||", 5)) & "###",
+                      "tFieldType=System.String|||System.String|||System.String|||System.Double|||System.Int32|||###",
                       "tFieldName=COID|||MDATE|||KEY3|||Amt|||Qty|||###",
                       "tLockIDDateCell=B3,N###", "tDescending=Y###", "tLastestDate=N###", "tAdvancedDateOptions=Y###",
                       "tLastestDataInEachField=N|||N###", "tAdvancedFilter=###", "tIDCompanyView=###", "tFunction=###", "tMacroName=Fmt"}, mLines)
@@ -34,6 +34,11 @@ Public Class RefreshStringTests
         Dim mGroups As String() = mRefresh.ConvertFieldageToArray({New EField("a", "v1", "T1", "CHAR", 2), New EField("b", "v2", "T1"), Nothing, New EField("c", "v3", "T2", "CHAR", 3), New EField("d", "v3", "T2", "CHAR", 1)})
         Assert.Equal({"3|||3|||T2|||v3,", "2|||0|||T1|||v1,v2,", "1|||4|||T2|||v3,"}, mGroups)
         Assert.Equal("3|||3|||T2|||v3,@@@2|||0|||T1|||v1,v2,@@@1|||4|||T2|||v3,", mRefresh.GenerateQueryStringSet(mGroups))
+        Assert.Equal({"1|||1|||PX|||BD,"}, mRefresh.ConvertFieldageToArray({Nothing, New EField("Bid", "BD", "PX", "CHAR", 1)}))
+        mRefresh.eArrField = {New EField("Open", "OP", "PX", "CHAR", 1), Nothing, New EField("Close", "CL", "PX", "CHAR", 1)}
+        Dim mString As String = mRefresh.GetRefreshString()
+        Assert.Contains("tSearchString=1|||0|||PX|||OP,CL,###", mString)
+        Assert.Contains("tFieldName=COID|||Open|||Close|||###", mString)
     End Sub
 
     <Fact>
@@ -55,5 +60,8 @@ Public Class RefreshStringTests
             mRefresh.eArrField = {New EField("Amt", "AMT", "T1", "DOUBLE", 3)}
             Assert.Contains("tFieldName=" & mCase.Item2 & "###", mRefresh.GetRefreshString())
         Next
+        Dim mMissing As New ClassExcel03RefreshString With {.eColumn_spec = Spec()}
+        mMissing.eArrField = {New EField("Amt", "AMT", "ZZ", "DOUBLE", 2)}
+        Assert.Contains("tFieldName=_0|||_1|||Amt|||###", mMissing.GetRefreshString())
     End Sub
 End Class
