@@ -35,13 +35,11 @@ Module Program
                 Dim mLine As String = mReader.ReadLine()
                 Do While mLine IsNot Nothing
                     Dim mAuthorized As Boolean = mExpected Is Nothing
-                    Dim mClose As Boolean = mLine.EndsWith("HTTP/1.0")
                     mLine = mReader.ReadLine()
                     Do While Not String.IsNullOrEmpty(mLine)
                         If mLine.StartsWith("Proxy-Authorization:", StringComparison.OrdinalIgnoreCase) Then
                             mAuthorized = mAuthorized Or mLine.Substring(20).Trim() = mExpected
                         End If
-                        mClose = mClose Or mLine.EndsWith("Connection: close", StringComparison.OrdinalIgnoreCase)
                         mLine = mReader.ReadLine()
                     Loop
                     Dim mBody As String = CType(mClient.Client.RemoteEndPoint, IPEndPoint).Address.ToString()
@@ -50,10 +48,8 @@ Module Program
                         mBody = ""
                         mHead = "HTTP/1.1 407 Proxy Authentication Required" & vbCrLf & "Proxy-Authenticate: Basic realm=""ShowClientIP"""
                     End If
-                    If mClose Then mHead = mHead & vbCrLf & "Connection: close"
                     Dim mBytes As Byte() = Encoding.UTF8.GetBytes(mHead & vbCrLf & "Content-Length: " & Encoding.UTF8.GetByteCount(mBody) & vbCrLf & vbCrLf & mBody)
                     mStream.Write(mBytes, 0, mBytes.Length)
-                    If mClose Then Exit Do
                     mLine = mReader.ReadLine()
                 Loop
             End Using

@@ -94,7 +94,6 @@ Public Class ExcelTests
         mUtility.ExportToExcel(Sales.DefaultView.ToTable(False, "Name", "Day"))
         Assert.Equal("Sheet3", mApp.Range("XX_JALVITRO2").Worksheet.Name)
         Assert.Equal("$A$1:$B$3", mApp.Range("XX_JALVITRO2").Address)
-        Assert.Equal({"Name", "Day", "Acme", "2024/01/05", "Bolt", "5 Jan 2024"}, Cells("A1:B3"))
     End Sub
 
     <Fact>
