@@ -7,7 +7,7 @@ Module ExcelModule
         On Error Resume Next
         Dim m_workbook As Object = GetObject(mWorkbookName)
         If m_workbook Is Nothing Then
-            objExcel = GetObject("Excel.Application")
+            objExcel = GetObject(, "Excel.Application")
             ' Returns True only when a running application was attached.
             Return IIf(objExcel Is Nothing, False, True)
         Else

@@ -329,9 +329,9 @@ Partial Public Class ExcelUtilityClass
                         Else
                             ' Numbers are written as formatted text with thousands separators and
                             ' up to five decimals, and the third section shows zero as "0". For
-                            ' example, 1234567.5 gives "1,234,567.5". DBNull leaves the cell
-                            ' empty.
-                            mMainData((r) + nColMergeFields, m) = Format(Val(mMainTable.Rows(r)(c)), "###,###,###,###.#####;;0")
+                            ' example, 1234567.5 gives "1,234,567.5". Dates and booleans go in as
+                            ' they are. DBNull leaves the cell empty.
+                            mMainData((r) + nColMergeFields, m) = If(TypeOf mMainTable.Rows(r)(c) Is Date Or TypeOf mMainTable.Rows(r)(c) Is Boolean, mMainTable.Rows(r)(c), Format(Val(mMainTable.Rows(r)(c)), "###,###,###,###.#####;;0"))
                         End If
                     Else 'data field value is String
                         'CONVERT DBNULL TO EMPTY STRING
@@ -342,7 +342,7 @@ Partial Public Class ExcelUtilityClass
                         If IsDate(mMainTable.Rows(r)(c).ToString & "") And Mid((mMainTable.Rows(r)(c).ToString & ""), 5, 1) = "/" Then
                             mMainData((r) + nColMergeFields, m) = mMainTable.Rows(r)(c)
                         ElseIf IsNumeric(mMainTable.Rows(r)(c)) Then
-                            mMainData((r) + nColMergeFields, m) = Format(Val(mMainTable.Rows(r)(c)), "###,###,###,###.#####;;0")
+                            mMainData((r) + nColMergeFields, m) = Format(CDbl(mMainTable.Rows(r)(c)), "###,###,###,###.#####;;0")
                         ElseIf IsDate(mMainTable.Rows(r)(c).ToString & "") Then
                             mMainData((r) + nColMergeFields, m) = "'" & mMainTable.Rows(r)(c)
                         Else
@@ -370,19 +370,25 @@ Partial Public Class ExcelUtilityClass
             If nColMergeFields > 1 Then
                 mTmpHeader = ""
                 Dim row_end As Integer
-                row_end = mRangeRowCount - 1
+                ' The sheet block leaves out the skipped column, so it is one column narrower
+                ' than mRangeRowCount counts.
+                Dim mLastColumn As Integer = mRangeRowCount - 1 - IIf(nHeaderOffset > 0, 1, 0)
+                row_end = mLastColumn
                 Dim column As Integer
 
                 ' Scans heading row 0 from right to left. row_end is the rightmost column of the
                 ' run being collected. When a new value appears, the run to its right (column + 1
-                ' to row_end) is merged, and its repeated texts have already been blanked. For A A
-                ' B B B, columns 2-4 are merged inside the loop and columns 0-1 after it. Blank
-                ' cells at the right end equal the empty starting mTmpHeader, so they join the run
-                ' to their left.
-                For column = mRangeRowCount - 1 To 0 Step -1
+                ' to row_end) is merged, and its repeated texts have already been blanked. Its
+                ' text sits at row_end, so it is moved to column + 1 first, because a merged cell
+                ' shows only its top-left value. For A A B B B, columns 2-4 are merged inside the
+                ' loop and columns 0-1 after it. Blank cells at the right end equal the empty
+                ' starting mTmpHeader, so they join the run to their left.
+                For column = mLastColumn To 0 Step -1
                     If Trim(objExcel.ActiveCell.Offset(row, column).Value) <> mTmpHeader Then
                         ''Call merge filed of columns
-                        If column < mRangeRowCount - 1 Then
+                        If column < mLastColumn Then
+                            objExcel.ActiveCell.Offset(row, row_end).value = ""
+                            objExcel.ActiveCell.Offset(row, column + 1).value = mTmpHeader
                             objExcel.Range(objExcel.ActiveCell.Offset(row, column + 1), objExcel.ActiveCell.Offset(row, row_end)).Select()
                             With objExcel.Selection
                                 .HorizontalAlignment = -4108
@@ -410,7 +416,8 @@ Partial Public Class ExcelUtilityClass
                 ' After the loop, the leftmost run spans columns 0 to row_end, and row_end = 0
                 ' means a single cell that needs no merge. Its text sits at row_end, so it is
                 ' moved to column 0 first, because a merged cell shows only its top-left value.
-                If row_end < mRangeRowCount - 1 Then
+                ' When one heading spans every column, that run is the whole row.
+                If row_end < mLastColumn Or mTmpHeader <> "" Then
                     If row_end <> 0 Then
                         '' if row of postion is 0 then ignor 
                         objExcel.ActiveCell.Offset(row, 0).value = mTmpHeader

@@ -113,9 +113,10 @@ Partial Public Class ExcelUtilityClass
          ' Text comparison ignores case, and the prefix may appear anywhere in the name.
          If InStr(mRangeName, RangePrefix, CompareMethod.Text) > 0 Then
             ' Suffixes are compared as numbers, so with XX_JALVITRO3 and XX_JALVITRO7 present the
-            ' next name is XX_JALVITRO8, not XX_JALVITRO4.
-            If Replace(mRangeName, RangePrefix, "") > mRangecount Then
-               mRangecount = Replace(mRangeName, RangePrefix, "")
+            ' next name is XX_JALVITRO8, not XX_JALVITRO4. The prefix is removed in any case, and
+            ' text that does not start with a number counts as 0.
+            If Val(Replace(mRangeName, RangePrefix, "", Compare:=CompareMethod.Text)) > mRangecount Then
+               mRangecount = Val(Replace(mRangeName, RangePrefix, "", Compare:=CompareMethod.Text))
             End If
          End If
       Next
@@ -168,7 +169,8 @@ Partial Public Class ExcelUtilityClass
          Dim range2 As Object = ExcelModule.objExcel.Range(mRangeName)
          ExcelModule.objExcel.Range(mRangeName).Select()
 
-         Return ExcelModule.objExcel.Range(mCellPosition).value.ToString
+         ' An empty cell gives "".
+         Return If(ExcelModule.objExcel.Range(mCellPosition).value, "").ToString
 
       End If
    End Function

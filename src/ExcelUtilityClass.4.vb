@@ -72,17 +72,17 @@ Partial Public Class ExcelUtilityClass
             ' A single-cell selection returns a scalar, not a 1-based two-dimensional array.
             If Not IsArray(ShtVal) Then
                 ' Splits at the first space, so "A100 Acme Corp" gives identifier "A100" and name
-                ' "Acme Corp".
+                ' "Acme Corp". The three lists take the same form as for several cells.
                 lPos = InStr(ShtVal, " ")
 
                 If lPos <= 0 Then
                     CompanyID = ShtVal & ","
-                    CID = ""
+                    CID = ","
                 Else
                     CompanyID = Replace(Trim(Mid(ShtVal, 1, lPos - 1)), ",", "") & ","
                     CID = Replace(Trim(Mid(ShtVal, lPos + 1)), ",", "") & ","
                 End If
-                CName = CompanyID
+                CName = If(lPos <= 0, CompanyID, Mid(CompanyID, 1, CompanyID.Length - 1) & " " & CID)
             Else
                 Dim CellValue As String
                 i = 1
@@ -142,12 +142,12 @@ Partial Public Class ExcelUtilityClass
 
                 If lPos <= 0 Then
                     CompanyID = ShtVal & ","
-                    CID = ""
+                    CID = ","
                 Else
                     CompanyID = Replace(Trim(Mid(ShtVal, 1, lPos - 1)), ",", "") & ","
                     CID = Replace(Trim(Mid(ShtVal, lPos + 1)), ",", "") & ","
                 End If
-                CName = CompanyID
+                CName = If(lPos <= 0, CompanyID, Mid(CompanyID, 1, CompanyID.Length - 1) & " " & CID)
             Else
                 Dim CellValue As String
                 i = 1

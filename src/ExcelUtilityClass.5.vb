@@ -164,7 +164,7 @@ Partial Public Class ExcelUtilityClass
 
     Public Function GetMaxColumnNumber() As Integer
         Dim mmsOfficeVersionNo As Integer
-        Dim mmsOfficeVersion As Integer
+        Dim mmsOfficeVersion As String
         mmsOfficeVersion = objExcel.version
         mmsOfficeVersionNo = InStr(mmsOfficeVersion, ".")
         If mmsOfficeVersionNo > 0 Then

@@ -263,18 +263,19 @@ Partial Public Class ExcelUtilityClass
                     If Not dt.Columns(iStartCol).DataType Is GetType(System.String) Then
                         If IsDBNull(dt.Rows(k).Item(iStartCol)) Then
                         Else
-                            ' Val reads only the leading number in the text. The format adds group
-                            ' separators, allows up to five decimals and shows zero as "0". A
-                            ' DBNull value leaves the array element empty, so the cell stays
-                            ' blank.
-                            aTohead(k + iTempColCount, SubQuery) = Format(Val(dt.Rows(k).Item(iStartCol) & ""), "###,###,###,###.#####;;0")
+                            ' Val reads the number itself, not its text, so the culture's decimal
+                            ' separator does not cut it. The format adds group separators, allows
+                            ' up to five decimals and shows zero as "0". Dates and booleans go in
+                            ' as they are. A DBNull value leaves the array element empty, so the
+                            ' cell stays blank.
+                            aTohead(k + iTempColCount, SubQuery) = If(TypeOf dt.Rows(k).Item(iStartCol) Is Date Or TypeOf dt.Rows(k).Item(iStartCol) Is Boolean, dt.Rows(k).Item(iStartCol), Format(Val(dt.Rows(k).Item(iStartCol)), "###,###,###,###.#####;;0"))
                         End If
                     Else
                         If IsDBNull(dt.Rows(k).Item(iStartCol)) Then
                         ElseIf IsDate(dt.Rows(k).Item(iStartCol)) And Mid(dt.Rows(k).Item(iStartCol) & "", 5, 1) = "/" Then
                             aTohead(k + iTempColCount, SubQuery) = dt.Rows(k).Item(iStartCol)
                         ElseIf IsNumeric(dt.Rows(k).Item(iStartCol)) Then
-                            aTohead(k + iTempColCount, SubQuery) = Format(Val(dt.Rows(k).Item(iStartCol)), "###,###,###,###.#####;;0")
+                            aTohead(k + iTempColCount, SubQuery) = Format(CDbl(dt.Rows(k).Item(iStartCol)), "###,###,###,###.#####;;0")
 
                         Else
                             If IsDate(dt.Rows(k).Item(iStartCol) & "") Then
@@ -299,14 +300,20 @@ Partial Public Class ExcelUtilityClass
         If mMergerHeaderMode = True Then
             If iTempColCount > 1 Then
                 sTemp = ""
-                iStartRow1 = iNoOfColumn - 1
+                ' The named range leaves out the skipped column, so it is one column narrower
+                ' than iNoOfColumn counts.
+                Dim iLastMergeCol As Integer = iNoOfColumn - 1 - IIf(j > 0, 1, 0)
+                iStartRow1 = iLastMergeCol
 
                 ' Walks the top heading row from right to left. A cell equal to the one on its
                 ' right is blanked. When the text changes, the run just passed is merged, and its
-                ' value stays in the run's rightmost cell.
-                For iLastCol = iNoOfColumn - 1 To 0 Step -1
+                ' value is first moved from the run's rightmost cell to its first cell, because a
+                ' merged cell shows only its top-left value.
+                For iLastCol = iLastMergeCol To 0 Step -1
                     If Trim(objExcel.ActiveCell.Offset(i, iLastCol).Value) <> sTemp Then
-                        If iLastCol < iNoOfColumn - 1 Then
+                        If iLastCol < iLastMergeCol Then
+                            objExcel.ActiveCell.Offset(i, iStartRow1).Value = ""
+                            objExcel.ActiveCell.Offset(i, iLastCol + 1).Value = sTemp
                             objExcel.Range(objExcel.ActiveCell.Offset(i, iLastCol + 1), objExcel.ActiveCell.Offset(i, iStartRow1)).Select()
                             With objExcel.Selection
                                 .HorizontalAlignment = -4108
@@ -330,8 +337,9 @@ Partial Public Class ExcelUtilityClass
 
                 ' The leftmost run is only merged after the loop. Its text is moved to column 0
                 ' and the old cell is blanked, so the value sits in the first cell of the merged
-                ' area. If the run starts and ends at column 0, nothing needs merging.
-                If iStartRow1 < iNoOfColumn - 1 Then
+                ' area. If the run starts and ends at column 0, nothing needs merging. When one
+                ' heading spans every column, that run is the whole row.
+                If iStartRow1 < iLastMergeCol Or sTemp <> "" Then
                     If iStartRow1 <> 0 Then
                         objExcel.ActiveCell.Offset(i, 0).value = sTemp
                         objExcel.ActiveCell.Offset(i, iStartRow1).value = ""

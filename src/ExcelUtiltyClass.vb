@@ -154,9 +154,9 @@ Partial Public Class ExcelUtilityClass
                                     mDateString &= mColValue & ","
                                 End If
                             Else
-                                ' The first matched value that is not a date ends the search and
-                                ' returns only the dates found so far.
-                                Return mDateString
+                                ' A matched value that is not a date is passed over and the search
+                                ' goes on.
+                                Continue For
                             End If
 
                         End If
@@ -255,7 +255,7 @@ Partial Public Class ExcelUtilityClass
                                     mDateString &= mColValue & ","
                                 End If
                             Else
-                                Return mDateString
+                                Continue For
 
                             End If
 

@@ -165,7 +165,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         ''' <summary>
-        ''' Merging keeps only the first value in the range, in its top-left cell.
+        ''' Merging keeps only the value of the top-left cell; the other values are lost.
         ''' </summary>
         Public Property MergeCells() As Boolean
             Get
@@ -174,8 +174,7 @@ Namespace Microsoft.Office.Interop.Excel
             Set(ByVal aMerge As Boolean)
                 mSheet.Merged.RemoveAll(Function(m) m.Row <= mLastRow And m.LastRow >= mRow And m.Column <= mLastColumn And m.LastColumn >= mColumn)
                 If aMerge Then
-                    Dim mFirst As Tuple(Of Integer, Integer) = FilledCells.OrderBy(Function(k) k.Item1).ThenBy(Function(k) k.Item2).FirstOrDefault
-                    Dim mKept As Object = If(mFirst Is Nothing, Nothing, GetCell(mFirst.Item1, mFirst.Item2))
+                    Dim mKept As Object = GetCell(mRow, mColumn)
                     Value = Nothing
                     SetCell(mRow, mColumn, mKept)
                     mSheet.Merged.Add(Me)

@@ -74,9 +74,22 @@ Public Class ExcelTests
         Assert.True(mApp.Range("C2:D2").MergeCells)
         Assert.False(mApp.Range("B2:C2").MergeCells)
         Assert.Equal("note", mUtility.GetComment("XX_JALVITRO1"))
+        mApp.Range("J1").Name = "xx_jalvitro3"
+        mApp.Range("J2").Name = "XX_JALVITRO_old"
         mApp.Range("H2").Select()
         mUtility.ExportToExcel(Sales)
-        Assert.Equal({"XX_JALVITRO1", "XX_JALVITRO2"}, mUtility.GetRanges())
+        Assert.Equal({"XX_JALVITRO1", "xx_jalvitro3", "XX_JALVITRO4", "XX_JALVITRO_old"}, mUtility.GetRanges())
+        ' One heading over every column is merged whole; dates, booleans and text with a
+        ' thousands separator keep their values.
+        Dim mShared As New DataTable
+        mShared.Columns.Add("Total---Day", GetType(Date))
+        mShared.Columns.Add("Total---Paid", GetType(Boolean))
+        mShared.Columns.Add("Total---Amount")
+        mShared.Rows.Add(New Date(2024, 1, 5), True, "1,234")
+        mApp.Range("B10").Select()
+        mUtility.ExportToExcel(mShared)
+        Assert.Equal({"Total", Nothing, Nothing, "Day", "Paid", "Amount", New Date(2024, 1, 5), True, "1,234"}, Cells("B10:D12"))
+        Assert.True(mApp.Range("B10:D10").MergeCells)
     End Sub
 
     <Fact>
@@ -117,6 +130,24 @@ Public Class ExcelTests
         mUtility.ExportToExcel(mGrid)
         Assert.Equal("Sheet2", mApp.Range("XX_JALVITRO1").Worksheet.Name)
         Assert.Equal("$A$1:$E$4", mApp.Range("XX_JALVITRO1").Address)
+        ' Under a decimal comma numbers keep their fractions, dates and booleans their values, and
+        ' a merged heading run shows its text.
+        Dim mTable As New DataTable
+        mTable.Columns.Add("Note")
+        mTable.Columns.Add("Total---Day", GetType(Date))
+        mTable.Columns.Add("Total---Paid", GetType(Boolean))
+        mTable.Columns.Add("Total---Amount", GetType(Double))
+        mTable.Rows.Add("1,234", New Date(2024, 1, 5), True, 3.25)
+        mUtility.mMergerHeaderMode = True
+        Dim mCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            mUtility.ExportToExcel(New DataGridView With {.AllowUserToAddRows = False, .BindingContext = New BindingContext, .DataSource = mTable})
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = mCulture
+        End Try
+        Assert.Equal({Nothing, "Total", Nothing, Nothing, "Note", "Day", "Paid", "Amount", "1,234", New Date(2024, 1, 5), True, "3,25"}, Cells("A1:D3"))
+        Assert.True(mApp.Range("B1:D1").MergeCells)
     End Sub
 
     <Fact>
@@ -135,6 +166,13 @@ Public Class ExcelTests
         mApp.Range("B2:C2").Name = "Commas"
         Put("C2", "A01 Alpha Corp", "B02", "C03 Gamma, Inc")
         Assert.Equal("A01,B02,C03,==>A01 Alpha Corp,B02,C03 Gamma Inc,==>Alpha Corp,,Gamma Inc,", mUtility.GetCompanyID("Commas", "2"))
+        ' A single cell gives the same lists as several cells do.
+        mApp.ActiveWorkbook.Sheets.Add()
+        mApp.Range("B2:B3").Name = "Solo"
+        Put("B3", "A100 Acme Corp")
+        Assert.Equal("A100,==>A100 Acme Corp,==>Acme Corp,", mUtility.GetCompanyID("Solo", "0"))
+        Put("B3", "B200")
+        Assert.Equal("B200,==>B200,==>,", mUtility.GetCompanyID("Solo", "0"))
     End Sub
 
     <Fact>
@@ -180,6 +218,7 @@ Public Class ExcelTests
         Assert.Equal("hello", mUtility.GetComment("Data"))
         Assert.Equal("", mUtility.GetComment("Sheet1"))
         Assert.Equal("ID7", mUtility.GetSingleCompanyID("Data", "B2"))
+        Assert.Equal("", mUtility.GetSingleCompanyID("Data", "C3"))
         mApp.ActiveWorkbook.Sheets.Add()
         Assert.Equal("Sheet2", mUtility.GetActiveSheetName())
         mUtility.SetActiveSheetName("Sheet1")
