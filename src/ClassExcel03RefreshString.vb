@@ -224,18 +224,21 @@ Public Class ClassExcel03RefreshString
             .mComment = .mComment & eRefreshString & ""
         End With
 
-        ' eCOID is empty when it was never set, so the export then gets no cell.
-        If eCOID() <> "" Then
-            'Export to Excel
-            eObj.ExportToExcel(eMainTable, "", eCOID(), Trim(eMacroName), eReportLayout, eLockBool)
-        Else
-            'Export to Excel
-            eObj.ExportToExcel(eMainTable, "", "", Trim(eMacroName), eReportLayout, eLockBool)
-        End If
+        ' Close runs even when the export throws, so the cursor is restored.
+        Try
+            ' eCOID is empty when it was never set, so the export then gets no cell.
+            If eCOID() <> "" Then
+                'Export to Excel
+                eObj.ExportToExcel(eMainTable, "", eCOID(), Trim(eMacroName), eReportLayout, eLockBool)
+            Else
+                'Export to Excel
+                eObj.ExportToExcel(eMainTable, "", "", Trim(eMacroName), eReportLayout, eLockBool)
+            End If
 
-        eFailed = True
-
-        eObj.Close()
+            eFailed = True
+        Finally
+            eObj.Close()
+        End Try
         eObj = Nothing
         WriteExcel = eFailed
     End Function
@@ -462,14 +465,16 @@ Public Class ClassExcel03RefreshString
     Public Function eGetUniqueColumnName(ByRef mMainTable As DataTable, ByVal mFieldName As String) As String
         Dim mCount As Integer = 0
 
-        ' One pass in column order. Each match bumps the suffix and drops the previous one. With
-        ' columns "Amt" and "Amt_1", "Amt" becomes "Amt_1" and then "Amt_2".
+        ' Each match bumps the suffix, drops the previous one and starts the scan again, so a
+        ' suffixed name anywhere in the table is found. With columns "Amt" and "Amt_1", "Amt"
+        ' becomes "Amt_1" and then "Amt_2".
         For c As Integer = 0 To mMainTable.Columns.Count - 1
             If mMainTable.Columns(c).ColumnName = mFieldName Then
                 mCount += 1
                 mFieldName = mFieldName & "_" & mCount
 
                 mFieldName = Replace(mFieldName, "_" & mCount - 1, "")
+                c = -1
             End If
         Next
         Return mFieldName
