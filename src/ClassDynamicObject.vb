@@ -28,7 +28,8 @@ Public Class ClassDynamicObject
     
     ''' <summary>
     ''' Each value is turned into text and followed by "#". A value that itself contains "#" shifts
-    ''' the fields when the string is split.
+    ''' the fields when the string is split. A property that cannot be read without an index, or
+    ''' not at all, gives an empty value, so the values stay in line with GetAllProperties.
     ''' </summary>
     Public Function GetAllPropertyValues(ByVal mObject As Object) As String
         Dim mString As String = ""
@@ -36,7 +37,7 @@ Public Class ClassDynamicObject
         Dim mPropertyInfo As PropertyInfo
         Dim Prop() As PropertyInfo = mType.GetProperties()
         For Each mPropertyInfo In Prop
-            mString = mString & (GetPropertyValue(mPropertyInfo.Name, mObject) & "#")
+            mString = mString & (If(mPropertyInfo.CanRead And mPropertyInfo.GetIndexParameters.Length = 0, GetPropertyValue(mPropertyInfo.Name, mObject), "") & "#")
         Next
         mString = If(mString.EndsWith(","), Mid(mString, 1, mString.Length - 1), mString)
         Return mString

@@ -87,6 +87,7 @@ Public Class ClassGetIPFromShowClientIP
                             If testproxyresponse.StatusCode = System.Net.HttpStatusCode.OK Then
                                 myStringBuilder.AppendLine("Proxy Server Timeout")
                             End If
+                            testproxyresponse.Close()
                         Catch ex2 As System.Exception '如果proxyer掛掉
                             myStringBuilder.AppendLine("JALVITRO Web Server Timeout")
                             'Proxy有問題
@@ -176,6 +177,7 @@ Public Class ClassGetIPFromShowClientIP
                             If testproxyresponse.StatusCode = System.Net.HttpStatusCode.OK Then
                                 myStringBuilder.AppendLine("Proxy Server Timeout")
                             End If
+                            testproxyresponse.Close()
                         Catch ex2 As System.Exception '如果proxyer掛掉
                             myStringBuilder.AppendLine("JALVITRO Web Server Timeout")
                             'Proxy有問題
@@ -216,6 +218,7 @@ AAA:
                                 If testproxyresponse.StatusCode = System.Net.HttpStatusCode.OK Then
                                     myStringBuilder.AppendLine("Proxy Server Timeout")
                                 End If
+                                testproxyresponse.Close()
                             Catch ex2 As System.Exception '如果proxyer掛掉
                                 myStringBuilder.AppendLine("JALVITRO Web Server Timeout")
                                 'Proxy有問題

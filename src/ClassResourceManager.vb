@@ -14,15 +14,16 @@ Public Class ClassResourceManager
     End Sub
 
     ''' <summary>
-    ''' Parameters fill %1, %2 and so on in argument order.
+    ''' Parameters fill %1, %2 and so on in argument order. The last is filled first, so %1 does
+    ''' not take the start of %10.
     ''' </summary>
     Public Function GetLocalString(id As String, ByVal ParamArray parameters() As String) As String
-        Dim nCount As Integer = 1
+        Dim nCount As Integer = parameters.Length
         Dim strValue As String = rm.GetString(id)
         Dim strparameter As String
-        For Each strparameter In parameters
+        For Each strparameter In Enumerable.Reverse(parameters)
             strValue = Replace(strValue, "%" & nCount, strparameter)
-            nCount += 1
+            nCount -= 1
         Next
         Return strValue
     End Function

@@ -111,20 +111,21 @@ Public Class ClassConfiguration2
         'Assign the "Executable" file map to the config object (not the "web.config")
         Dim configFile As New ExeConfigurationFileMap
         configFile.ExeConfigFilename = mExeFileName & ".exe.config"
-        'Open the specified phisical XML file as a System.Configuration.Configuration
-        configuration = ConfigurationManager.OpenMappedExeConfiguration(configFile, ConfigurationUserLevel.None)
-
-        '//
-        '//HOW TO READ SECTIONS
-        '//
-
         Dim appsettings As System.Configuration.ClientSettingsSection
-        'directly read an a section from the config object whose name is known
-        appsettings = configuration.GetSection("userSettings/" & mSetting)
+        ' The current directory is set back even when opening the file or GetSection throws.
+        Try
+            'Open the specified phisical XML file as a System.Configuration.Configuration
+            configuration = ConfigurationManager.OpenMappedExeConfiguration(configFile, ConfigurationUserLevel.None)
 
-        ' If opening the file or GetSection throws, this line is never reached and the current
-        ' directory stays at the startup path.
-        Environment.CurrentDirectory = mCurDir
+            '//
+            '//HOW TO READ SECTIONS
+            '//
+
+            'directly read an a section from the config object whose name is known
+            appsettings = configuration.GetSection("userSettings/" & mSetting)
+        Finally
+            Environment.CurrentDirectory = mCurDir
+        End Try
 
         '//
         '//READ VALUES FROM SPECIFIED SECTIONS (IF LOADED)
@@ -144,18 +145,20 @@ Public Class ClassConfiguration2
         Dim configFile As New ExeConfigurationFileMap
         configFile.ExeConfigFilename = mExeFileName & ".exe.config"
         Dim SectionName As String = "applicationSettings/" & mSetting
-        'Open the specified phisical XML file as a System.Configuration.Configuration
-        configuration = ConfigurationManager.OpenMappedExeConfiguration(configFile, ConfigurationUserLevel.None)
-
-        '//
-        '//HOW TO READ SECTIONS
-        '//
-
         Dim appsettings As System.Configuration.ClientSettingsSection
-        'directly read an a section from the config object whose name is known
-        appsettings = configuration.GetSection(SectionName)
+        Try
+            'Open the specified phisical XML file as a System.Configuration.Configuration
+            configuration = ConfigurationManager.OpenMappedExeConfiguration(configFile, ConfigurationUserLevel.None)
 
-        Environment.CurrentDirectory = mCurDir
+            '//
+            '//HOW TO READ SECTIONS
+            '//
+
+            'directly read an a section from the config object whose name is known
+            appsettings = configuration.GetSection(SectionName)
+        Finally
+            Environment.CurrentDirectory = mCurDir
+        End Try
 
         '//
         '//READ VALUES FROM SPECIFIED SECTIONS (IF LOADED)
