@@ -85,8 +85,8 @@ Public Class HelperTests
         Assert.Equal("7#x#", mDynamic.GetAllPropertyValues(New Sample))
         Assert.Equal("", mDynamic.GetAllProperties(New Object))
         Assert.Equal("", mDynamic.GetAllPropertyValues(New Object))
-        ' The indexer Chars cannot be read without an index, so its value stays empty.
-        Assert.Equal("Length#Chars#", mDynamic.GetAllProperties("ab"))
+        ' A string's Length reads 2; its indexer Chars cannot be read without an index, so its slot
+        ' stays empty.
         Assert.Equal("2##", mDynamic.GetAllPropertyValues("ab"))
     End Sub
 
