@@ -114,12 +114,12 @@ Partial Public Class ExcelUtilityClass
 
         objRange1 = objExcel.Selection
         With objRange1
-            .VerticalAlignment = -4108
+            .VerticalAlignment = XlVAlign.xlVAlignCenter
             .WrapText = False
             .Orientation = 0
             .AddIndent = False
             .ShrinkToFit = False
-            .ReadingOrder = -5002
+            .ReadingOrder = XlReadingOrder.xlContext
             .MergeCells = False
         End With
         '4.01 Enhance---------------------------
@@ -317,13 +317,13 @@ Partial Public Class ExcelUtilityClass
                             objExcel.Range(objExcel.ActiveCell.Offset(i, iLastCol + 1), objExcel.ActiveCell.Offset(i, iStartRow1)).Select()
                             With objExcel.Selection
                                 .HorizontalAlignment = -4108
-                                .VerticalAlignment = -4108
+                                .VerticalAlignment = XlVAlign.xlVAlignCenter
                                 .WrapText = False
                                 .Orientation = 0
                                 .AddIndent = False
                                 .IndentLevel = 0
                                 .ShrinkToFit = False
-                                .ReadingOrder = -5002
+                                .ReadingOrder = XlReadingOrder.xlContext
                                 .MergeCells = True
                             End With
                             objDataReportActiveCell.select()
@@ -346,13 +346,13 @@ Partial Public Class ExcelUtilityClass
                         objExcel.Range(objExcel.ActiveCell.Offset(i, 0), objExcel.ActiveCell.Offset(i, iStartRow1)).Select()
                         With objExcel.Selection
                             .HorizontalAlignment = -4108
-                            .VerticalAlignment = -4108
+                            .VerticalAlignment = XlVAlign.xlVAlignCenter
                             .WrapText = False
                             .Orientation = 0
                             .AddIndent = False
                             .IndentLevel = 0
                             .ShrinkToFit = False
-                            .ReadingOrder = -5002
+                            .ReadingOrder = XlReadingOrder.xlContext
                             .MergeCells = True
                         End With
                     End If

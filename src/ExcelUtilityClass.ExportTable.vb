@@ -139,15 +139,15 @@ Partial Public Class ExcelUtilityClass
         End If
         ' Resets alignment and unmerges the heading rows left by an earlier export, so new values
         ' can be written and merged again. The row string is like "5:7" for start row 5 and three
-        ' heading rows; -4108 is xlCenter and -5002 is xlContext.
+        ' heading rows.
         objExcel.ActiveSheet.Rows(mStartRowIndex & ":" & mStartRowIndex + nColMergeFields - 1).select
         With objExcel.Selection
-            .VerticalAlignment = -4108
+            .VerticalAlignment = XlVAlign.xlVAlignCenter
             .WrapText = False
             .Orientation = 0
             .AddIndent = False
             .ShrinkToFit = False
-            .ReadingOrder = -5002
+            .ReadingOrder = XlReadingOrder.xlContext
             .MergeCells = False
         End With
         ' GetCellPosition reads the active cell, which the row selection above moved.
@@ -392,13 +392,13 @@ Partial Public Class ExcelUtilityClass
                             objExcel.Range(objExcel.ActiveCell.Offset(row, column + 1), objExcel.ActiveCell.Offset(row, row_end)).Select()
                             With objExcel.Selection
                                 .HorizontalAlignment = -4108
-                                .VerticalAlignment = -4108
+                                .VerticalAlignment = XlVAlign.xlVAlignCenter
                                 .WrapText = False
                                 .Orientation = 0
                                 .AddIndent = False
                                 .IndentLevel = 0
                                 .ShrinkToFit = False
-                                .ReadingOrder = -5002
+                                .ReadingOrder = XlReadingOrder.xlContext
                                 .MergeCells = True
                             End With
                             ' Offsets are relative to the active cell, and selecting the block
@@ -425,13 +425,13 @@ Partial Public Class ExcelUtilityClass
                         objExcel.Range(objExcel.ActiveCell.Offset(row, 0), objExcel.ActiveCell.Offset(row, row_end)).Select()
                         With objExcel.Selection
                             .HorizontalAlignment = -4108
-                            .VerticalAlignment = -4108
+                            .VerticalAlignment = XlVAlign.xlVAlignCenter
                             .WrapText = False
                             .Orientation = 0
                             .AddIndent = False
                             .IndentLevel = 0
                             .ShrinkToFit = False
-                            .ReadingOrder = -5002
+                            .ReadingOrder = XlReadingOrder.xlContext
                             .MergeCells = True
                         End With
 

@@ -1,4 +1,4 @@
-' Replacement for the two enums of the Excel interop assembly that ExcelUtilityClass.UnMerge uses.
+' Replacement for the two enums of the Excel interop assembly that ExcelUtilityClass uses.
 ' The interop package is not served here; the values are Excel's own.
 Namespace Microsoft.Office.Interop.Excel
 
