@@ -22,7 +22,6 @@ Public Class ClassDynamicObject
         For Each mPropertyInfo In Prop
             mString = mString & mPropertyInfo.Name & "#"
         Next
-        mString = If(mString.EndsWith(","), Mid(mString, 1, mString.Length - 1), mString)
         Return mString
     End Function
     
@@ -39,7 +38,6 @@ Public Class ClassDynamicObject
         For Each mPropertyInfo In Prop
             mString = mString & (If(mPropertyInfo.CanRead And mPropertyInfo.GetIndexParameters.Length = 0, GetPropertyValue(mPropertyInfo.Name, mObject), "") & "#")
         Next
-        mString = If(mString.EndsWith(","), Mid(mString, 1, mString.Length - 1), mString)
         Return mString
     End Function
     

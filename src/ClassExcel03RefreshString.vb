@@ -131,17 +131,11 @@ Public Class ClassExcel03RefreshString
             Return yfCoidCell & ""
         End Get
         Set(ByVal Value As String)
-            Dim a As String
             If Trim("" & Value) = "" Then Exit Property
 
-            a = Trim(Value & "")
-            If bSetCode Then
-                yfCOIDBoolean = True
-            Else
-                yfCOIDBoolean = False
-            End If
+            yfCOIDBoolean = bSetCode
             yfCoidCell = Value
-            yfCOIDString = Trim("" & a) & "," & IIf(bSetCode, "Y", "N")
+            yfCOIDString = Trim(Value) & "," & IIf(bSetCode, "Y", "N")
         End Set
     End Property
 
@@ -271,46 +265,42 @@ Public Class ClassExcel03RefreshString
             eCDataType = eCDataType & eColumn.DataType.ToString & eFieldDelimeter
         Next
 
-        If 1 = 1 Then
-            Dim mFieldLastDateString As String = ""
-            ' One Y or N per non-null field, in array order, joined by "|||". Null entries are
-            ' skipped, so the count can be lower than the array length.
-            For Each eF As ClassEField In eArrField
-                If Not eF Is Nothing Then
-                    With eF
-                        If mFieldLastDateString <> "" Then
-                            mFieldLastDateString = mFieldLastDateString & "" & eFieldDelimeter & ""
-                        End If
-                        If .last = False Then
-                            mFieldLastDateString = mFieldLastDateString & "N"
-                        Else
-                            mFieldLastDateString = mFieldLastDateString & "Y"
-                        End If
-                    End With
-                End If
-            Next
+        Dim mFieldLastDateString As String = ""
+        ' One Y or N per non-null field, in array order, joined by "|||". Null entries are
+        ' skipped, so the count can be lower than the array length.
+        For Each eF As ClassEField In eArrField
+            If Not eF Is Nothing Then
+                With eF
+                    If mFieldLastDateString <> "" Then
+                        mFieldLastDateString = mFieldLastDateString & "" & eFieldDelimeter & ""
+                    End If
+                    If .last = False Then
+                        mFieldLastDateString = mFieldLastDateString & "N"
+                    Else
+                        mFieldLastDateString = mFieldLastDateString & "Y"
+                    End If
+                End With
+            End If
+        Next
 
-            ' Each section is "prefix=value###" plus a newline, in this fixed order. The macro
-            ' line ends the string with no "###".
-            eRefreshString = eRefreshString & _
-             "" & MycReportLayout & eReportLayout & "###" & vbNewLine _
-            & "" & MycExcelFormat & eExcelFormat & "###" & vbNewLine _
-            & "" & MycSortedColumn & eSortedColumn & "###" & vbNewLine _
-            & "" & MycQueryString & eQueryString & "###" & vbNewLine _
-            & "" & MycFieldDataType & eCDataType & "###" & vbNewLine _
-            & "" & MycFieldHeader & eCHeader & "###" & vbNewLine _
-            & "" & MycCOID & yfCOIDString & "###" & vbNewLine _
-            & "" & MycDateDescending & IIf(eDateDescending, "Y", "N") & "###" & vbNewLine _
-            & "" & MycUseLastDate & IIf(eUseLastDate, "Y", "N") & "###" & vbNewLine _
-            & "" & MycAdvancedDateOption & IIf(eAdvancedDateOption, "Y", "N") & "###" & vbNewLine _
-            & "" & MycLastDateArray & mFieldLastDateString & "###" & vbNewLine _
-            & "" & MycAdvanceFilter & Trim(eAdvanceFilter) & "###" & vbNewLine _
-            & "" & MycCompanyList & IIf(Trim("" & eCompanyList) = "", "", eCompanyList) & "###" & vbNewLine _
-            & "" & MycFunctionName & eFunctionName & "###" & vbNewLine _
-            & "" & MycMacroName & Trim(eMacroName) & ""
-
-            eRefreshString = eRefreshString & ""
-        End If
+        ' Each section is "prefix=value###" plus a newline, in this fixed order. The macro
+        ' line ends the string with no "###".
+        eRefreshString = _
+         "" & MycReportLayout & eReportLayout & "###" & vbNewLine _
+        & "" & MycExcelFormat & eExcelFormat & "###" & vbNewLine _
+        & "" & MycSortedColumn & eSortedColumn & "###" & vbNewLine _
+        & "" & MycQueryString & eQueryString & "###" & vbNewLine _
+        & "" & MycFieldDataType & eCDataType & "###" & vbNewLine _
+        & "" & MycFieldHeader & eCHeader & "###" & vbNewLine _
+        & "" & MycCOID & yfCOIDString & "###" & vbNewLine _
+        & "" & MycDateDescending & IIf(eDateDescending, "Y", "N") & "###" & vbNewLine _
+        & "" & MycUseLastDate & IIf(eUseLastDate, "Y", "N") & "###" & vbNewLine _
+        & "" & MycAdvancedDateOption & IIf(eAdvancedDateOption, "Y", "N") & "###" & vbNewLine _
+        & "" & MycLastDateArray & mFieldLastDateString & "###" & vbNewLine _
+        & "" & MycAdvanceFilter & Trim(eAdvanceFilter) & "###" & vbNewLine _
+        & "" & MycCompanyList & IIf(Trim("" & eCompanyList) = "", "", eCompanyList) & "###" & vbNewLine _
+        & "" & MycFunctionName & eFunctionName & "###" & vbNewLine _
+        & "" & MycMacroName & Trim(eMacroName) & ""
 
         GetRefreshString = "" & eRefreshString
     End Function
@@ -512,9 +502,7 @@ Public Class ClassExcel03RefreshString
         If mNoOfKey >= 1 Then 'first key
             Try
                 mFieldName = eDRow(0)("CNAME")
-                mFieldName = eDRow(0)("CNAME")
                 If eLanguage.ToUpper() = "ENGLISH" Then
-                    mFieldName = eDRow(0)("ENAME")
                     mFieldName = eDRow(0)("ENAME")
                 End If
                 mColumn(0).Caption = mFieldName
@@ -530,9 +518,7 @@ Public Class ClassExcel03RefreshString
         If mNoOfKey >= 2 Then
             Try
                 mFieldName = eDRow(1)("CNAME")
-                mFieldName = eDRow(1)("CNAME")
                 If eLanguage.ToUpper() = "ENGLISH" Then
-                    mFieldName = eDRow(1)("ENAME")
                     mFieldName = eDRow(1)("ENAME")
                 End If
                 mColumn(1).Caption = mFieldName
@@ -546,9 +532,7 @@ Public Class ClassExcel03RefreshString
         If mNoOfKey >= 3 Then
             Try
                 mFieldName = eDRow(2)("CNAME")
-                mFieldName = eDRow(2)("CNAME")
                 If eLanguage.ToUpper() = "ENGLISH" Then
-                    mFieldName = eDRow(2)("ENAME")
                     mFieldName = eDRow(2)("ENAME")
                 End If
                 mColumn(2).Caption = mFieldName
@@ -562,9 +546,7 @@ Public Class ClassExcel03RefreshString
         If mNoOfKey >= 4 Then
             Try
                 mFieldName = eDRow(3)("CNAME")
-                mFieldName = eDRow(3)("CNAME")
                 If eLanguage.ToUpper() = "ENGLISH" Then
-                    mFieldName = eDRow(3)("ENAME")
                     mFieldName = eDRow(3)("ENAME")
                 End If
                 mColumn(3).Caption = mFieldName
@@ -578,9 +560,7 @@ Public Class ClassExcel03RefreshString
         If mNoOfKey >= 5 Then
             Try
                 mFieldName = eDRow(4)("CNAME")
-                mFieldName = eDRow(4)("CNAME")
                 If eLanguage.ToUpper() = "ENGLISH" Then
-                    mFieldName = eDRow(4)("ENAME")
                     mFieldName = eDRow(4)("ENAME")
                 End If
                 mColumn(4).Caption = mFieldName

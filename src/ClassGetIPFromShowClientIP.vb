@@ -105,7 +105,6 @@ Public Class ClassGetIPFromShowClientIP
             Dim myencoding As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
             Dim streamreader As New System.IO.StreamReader(mystream, myencoding)
             Dim c(256) As Char
-            Dim mystr As String = ""
             ' Reads up to 256 characters per call until Read returns 0 at the end of the stream.
             Dim nread As Integer = streamreader.Read(c, 0, 256)
             Do While nread > 0
@@ -237,7 +236,6 @@ AAA:
             Dim myencoding As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
             Dim streamreader As New System.IO.StreamReader(mystream, myencoding)
             Dim c(256) As Char
-            Dim mystr As String = ""
             Dim nread As Integer = streamreader.Read(c, 0, 256)
             Do While nread > 0
                 mystringbuilder2.Append(New String(c, 0, nread))

@@ -9,7 +9,7 @@ Module ExcelModule
         If m_workbook Is Nothing Then
             objExcel = GetObject(, "Excel.Application")
             ' Returns True only when a running application was attached.
-            Return IIf(objExcel Is Nothing, False, True)
+            Return objExcel IsNot Nothing
         Else
             objExcel = m_workbook.Application
             If Err.Number <> 0 Then Return False

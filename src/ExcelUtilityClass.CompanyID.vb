@@ -4,17 +4,14 @@ Option Explicit On
 Imports System.Windows.Forms
 Imports System.Environment
 Imports System.Data.SqlClient
-Imports MyCommonLibrary.FunctionModule
 
 Partial Public Class ExcelUtilityClass
 
     Public Function GetCompanyID(ByVal mRangeName As String, ByVal mReportLayoutID As String, Optional ByVal bSingleDate As Boolean = False) As String
-        Dim objRange As Object
         Dim lRow As Integer
         Dim lColumn As Integer
         Dim i As Integer
         Dim CompanyID As String
-        Dim aryArrID As Object
 
         Dim CID As String
         Dim NewCID As String
@@ -30,7 +27,6 @@ Partial Public Class ExcelUtilityClass
         lPos = 0
 
         Dim bDoCommand As Boolean
-        Dim mVisible As Boolean
         bDoCommand = True
 
         ' With no open workbook, the result is a null string.
@@ -39,7 +35,6 @@ Partial Public Class ExcelUtilityClass
             Exit Function
         End If
 
-        objRange = objExcel.Range(mRangeName)
         objExcel.Range(mRangeName).Select()
 
         Call GetCompanyStartPosition(mReportLayoutID, lRow, lColumn, bDoCommand, bSingleDate)
@@ -51,7 +46,7 @@ Partial Public Class ExcelUtilityClass
         ' From here on, lRow and lColumn are absolute sheet positions.
         lRow = objExcel.ActiveCell.Row
         lColumn = objExcel.ActiveCell.Column
-        Dim iTotalRows As Integer = objExcel.Selection.Rows.Count
+        Dim iTotalRows As Integer
         ' 11 is xlCellTypeLastCell. The last used cell bounds the scan in both directions.
         Dim objLast As Object = objExcel.ActiveSheet.Cells.SpecialCells(11)
         Dim lastRow As Integer = objLast.Row
@@ -62,7 +57,6 @@ Partial Public Class ExcelUtilityClass
         If bDoCommand Then
             objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(lastRow - objExcel.ActiveCell.row, 0).address(True, True)).select()
 
-            Dim iRow As Integer = objExcel.Selection.Row
             Dim iCol As Integer = objExcel.Selection.Column
             ' The selection starts at the active cell, so this is 1, the first column of the value
             ' array.
@@ -133,7 +127,6 @@ Partial Public Class ExcelUtilityClass
             objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(0, lastCol - objExcel.ActiveCell.column).address(True, True)).select()
 
             Dim iRow As Integer = objExcel.Selection.Row
-            Dim iCol As Integer = objExcel.Selection.Column
             Dim lastRows As Object = lRow - iRow + 1
             objExcel.screenUpdating = True
             Dim ShtVal As Object = objExcel.selection.value
@@ -245,7 +238,7 @@ Partial Public Class ExcelUtilityClass
 
         Dim vParts As Object = Split(mValue, "/")
 
-        Return IIf(UBound(vParts, 1) = 2, True, False)
+        Return UBound(vParts, 1) = 2
 
     End Function
 

@@ -5,13 +5,12 @@ Partial Public Class ExcelUtilityClass
         Dim mDateEXPositionColumn As Integer
         Dim bDateEXSameRow As Boolean = True
         Dim iDate, mActCol, mActRow As Integer
-        Dim mRange
         Dim mXDate As String = ""
         Dim iLast As Integer
         Dim mTmparray
         Dim mLastCell
         Dim mrngRow
-        Dim mColumnCount, mRowCount, mTempColumnCount, mTempRowCount As Integer
+        Dim mRowCount As Integer
         Dim mxColCount, mxRowCount As Integer
         Dim mDate As String
 
@@ -21,7 +20,6 @@ Partial Public Class ExcelUtilityClass
             Return Nothing
         End If
 
-        mRange = objExcel.Range(mRangeName)
         ' Selecting the range makes its top-left cell active, and every later Offset and address
         ' is measured from that cell.
         objExcel.Range(mRangeName).Select()
@@ -33,15 +31,12 @@ Partial Public Class ExcelUtilityClass
         mActCol = objExcel.ActiveCell.Column
         If bDateEXSameRow = False Then
             iLast = objExcel.Range(mRangeName).columns.Count
-            mTempColumnCount = objExcel.ActiveCell.Column
-            mTempRowCount = objExcel.ActiveCell.Row
             ' Constant 11 is the last-used-cell type, so its column bounds how far the date row is
             ' read.
             mLastCell = objExcel.ActiveSheet.Cells.SpecialCells(11)
             mxColCount = mLastCell.Column
             objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(0, mxColCount - objExcel.ActiveCell.column).address(True, True)).select()
             mRowCount = objExcel.Selection.Row
-            mColumnCount = objExcel.Selection.Column
             ' The selection starts at the active cell, so this is always 1 (row 5 minus 5 plus 1).
             mrngRow = mActRow - mRowCount + 1
             objExcel.screenUpdating = True
@@ -94,10 +89,8 @@ Partial Public Class ExcelUtilityClass
             iLast = objExcel.Range(mRangeName).Rows.Count
             mLastCell = objExcel.ActiveSheet.Cells.SpecialCells(11)
             mxRowCount = mLastCell.Row
-            mTempColumnCount = objExcel.ActiveCell.Column
             objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(mxRowCount - objExcel.ActiveCell.row, 0).address(True, True)).select()
             mRowCount = objExcel.Selection.Row
-            mColumnCount = objExcel.Selection.Column
             mrngRow = mActRow - mRowCount + 1
             objExcel.screenUpdating = True
             mTmparray = objExcel.selection.value

@@ -23,7 +23,6 @@ Partial Public Class ExcelUtilityClass
 
         Dim c As Object
 
-        Dim mCol As Integer
         Dim mRow2 As Integer
 
         Dim t As Object
@@ -39,8 +38,6 @@ Partial Public Class ExcelUtilityClass
             '対処療法として、エラーとせず、Nothingを返すようにする
             Return Nothing
         End If
-
-        c = objExcel.Range(mRangeName)
 
         '''開始位置を求める
         objExcel.Range(mRangeName).Select()
@@ -67,10 +64,6 @@ Partial Public Class ExcelUtilityClass
             With objExcel.Range(mRangeName)
 
                 mColumn = .columns.Count
-
-                '   アクティブセル位置の行数と列数
-                mCol = objExcel.ActiveCell.Column
-                mRow2 = objExcel.ActiveCell.Row
 
                 With objExcel.ActiveSheet.Cells
 
@@ -186,7 +179,6 @@ Partial Public Class ExcelUtilityClass
             End With
 
             '検索するコレクションを決めて
-            mCol = objExcel.ActiveCell.Column
             ' Selects a two-column block from the active cell down to the last used row of the
             ' sheet.
             objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(mRow2 - objExcel.activecell.row, 1).address(True, True)).select()

@@ -12,24 +12,20 @@ Partial Public Class ExcelUtilityClass
         Dim iColumns As Integer = dt.Columns.Count
         Dim i As Integer = 0
         Dim sCellPosition As String
-        Dim iAdditionListitem As Integer, sTemp As String
+        Dim sTemp As String
         Dim aTohead(,) As Object, k As Integer, j As Integer
-        Dim objRange1 As Object, iLastCOIDRow As Integer
-        Dim iLastRow As Integer, iLastCol As Integer, SubQuery As Integer, iStartCol As Integer
-        Dim vTemp As Object, y As Integer
-        Dim iStartRow As Integer, iEndRow As Integer
+        Dim iLastCol As Integer, SubQuery As Integer, iStartCol As Integer
+        Dim vTemp As Object
         Dim objDataReportEntities As Integer, objDataReportActiveCell As Object
         Dim objDataRowData As Integer, iNoOfColumn As Integer
-        Dim aSpiltTemp As Array, iTempColCount As Integer, iStartRow1 As Integer, iMergeFieldList As Integer, iMovediff As Integer
-        Dim aSplitMacro As Array, macCount As Integer, ay As Integer, aTempParaList As Array, iPosstr As Integer, liMove As Integer, z As Integer
-        Dim x As Integer
+        Dim aSpiltTemp As Array, iTempColCount As Integer, iStartRow1 As Integer, iMovediff As Integer
+        Dim aSplitMacro As Array, macCount As Integer, ay As Integer, aTempParaList As Array, z As Integer
 
         objExcel.ScreenUpdating = True
 
         ' The new sheet goes after the last sheet and is activated, so every later ActiveSheet and
         ' ActiveCell call targets it.
         If bNewSheet = True Then
-            y = objExcel.ActiveWorkbook.Sheets.Count
             vTemp = objExcel.ActiveWorkbook.Sheets.Add
             vTemp.Move(After:=objExcel.Sheets(objExcel.Sheets.Count))
             vTemp.Activate()
@@ -111,9 +107,7 @@ Partial Public Class ExcelUtilityClass
             End If
         End If
         objExcel.ActiveSheet.Rows(objDataReportEntities & ":" & objDataReportEntities + iTempColCount - 1).select()
-
-        objRange1 = objExcel.Selection
-        With objRange1
+        With objExcel.Selection
             .VerticalAlignment = XlVAlign.xlVAlignCenter
             .WrapText = False
             .Orientation = 0
@@ -122,8 +116,6 @@ Partial Public Class ExcelUtilityClass
             .ReadingOrder = XlReadingOrder.xlContext
             .MergeCells = False
         End With
-        '4.01 Enhance---------------------------
-        objRange1 = Nothing
         ' Selecting the heading rows moved the active cell, so the anchor is selected again before
         ' its address is read.
         objDataReportActiveCell.select()
@@ -255,7 +247,6 @@ Partial Public Class ExcelUtilityClass
             Next
         End If
 
-        sTemp = ""
         For k = 0 To iRows - 1
             SubQuery = 0
             For iStartCol = 0 To iNoOfColumn - 1
@@ -281,7 +272,7 @@ Partial Public Class ExcelUtilityClass
                             If IsDate(dt.Rows(k).Item(iStartCol) & "") Then
                                 aTohead(k + iTempColCount, SubQuery) = "'" & dt.Rows(k).Item(iStartCol)
                             Else
-                                aTohead(k + iTempColCount, SubQuery) = sTemp & dt.Rows(k).Item(iStartCol) & ""
+                                aTohead(k + iTempColCount, SubQuery) = dt.Rows(k).Item(iStartCol) & ""
                             End If
                         End If
                     End If

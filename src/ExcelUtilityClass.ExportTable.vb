@@ -36,7 +36,6 @@ Partial Public Class ExcelUtilityClass
         ' The new sheet is moved to the end and activated, so the export lands on it.
         If bNewSheet Then
 
-            Dim mNewSheetCount As Integer = objExcel.ActiveWorkbook.Sheets.Count
             Dim mNewSheet = objExcel.ActiveWorkbook.Sheets.Add()
             mNewSheet.Move(After:=objExcel.Sheets(objExcel.Sheets.Count))
             mNewSheet.Activate()
@@ -314,7 +313,6 @@ Partial Public Class ExcelUtilityClass
 
 
         'POPULATE THE VALUES IN THE DATA TABLE INTO 
-        Dim mTmpCOA_DESC As String = ""
         Dim r As Integer
         For r = 0 To nRows - 1
             m = 0
@@ -346,7 +344,7 @@ Partial Public Class ExcelUtilityClass
                         ElseIf IsDate(mMainTable.Rows(r)(c).ToString & "") Then
                             mMainData((r) + nColMergeFields, m) = "'" & mMainTable.Rows(r)(c)
                         Else
-                            mMainData((r) + nColMergeFields, m) = mTmpCOA_DESC & mMainTable.Rows(r)(c).ToString & ""
+                            mMainData((r) + nColMergeFields, m) = mMainTable.Rows(r)(c).ToString
                         End If
                     End If
                     m = m + 1

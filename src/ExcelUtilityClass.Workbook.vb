@@ -95,7 +95,6 @@ Partial Public Class ExcelUtilityClass
    ''' 并且在一個Excel工作表中最多不会超過由数字组成的99999個，足够了。</remarks>
    Private Function AssignRangeName() As String
       Dim mRangecount As Integer = 0
-      Dim i As Object = 1
       ' With no workbook open there are no names to scan, so numbering starts at 1.
       If ExcelModule.objExcel.ActiveWorkbook Is Nothing Then
          Return RangePrefix & "1"
@@ -166,7 +165,6 @@ Partial Public Class ExcelUtilityClass
 
          Return Nothing
       Else
-         Dim range2 As Object = ExcelModule.objExcel.Range(mRangeName)
          ExcelModule.objExcel.Range(mRangeName).Select()
 
          ' An empty cell gives "".
