@@ -4,7 +4,7 @@ Partial Public Class ExcelUtilityClass
 #Region "Excel functions"
 
     Public Sub ExportToExcel(ByVal DataGridView1 As DataGridView, Optional ByVal mRangeName As String = "", Optional ByVal mCOID As String = "", Optional ByVal mMacroName As String = "", Optional ByVal mReportLayout As Integer = 0, Optional ByVal bCO_ID As Boolean = True)
-        '3.00 Special Function for M09-C-100 & M09-A-100 Layout- mCOID is line code or agents ID for M09-C-100 and M09-A-100.
+        ' Special Function for M09-C-100 & M09-A-100 Layout- mCOID is line code or agents ID for M09-C-100 and M09-A-100.
         Dim iRows As Integer = DataGridView1.Rows.Count
         ' DataSource must be a DataTable. Data rows are read from dt using the grid's row count,
         ' so both counts must agree.
@@ -39,7 +39,6 @@ Partial Public Class ExcelUtilityClass
         ' column is skipped. The skipped column holds the identifier that is later written once
         ' into the mCOID cell.
         j = 0
-        '3.00 Change in If Condition
         If mCOID.Length > 0 Then
             If bCO_ID = True Then
                 Select Case mReportLayout
@@ -129,11 +128,11 @@ Partial Public Class ExcelUtilityClass
             iLastCol = iColumns + (objDataRowData - 1) - IIf(j > 0, 1, 0)
         End If
         iNoOfColumn = iLastCol - (objDataRowData - 1) + IIf(j > 0, 1, 0)
-        '1.07 Impor 4. Getting the Last column and Row and Selecting the Last Cell and addding the Name of Excel range. 
+        ' Getting the Last column and Row and Selecting the Last Cell and addding the Name of Excel range.
         objExcel.Cells(iRows + iTempColCount + objDataReportEntities - 1, iLastCol).select()
         sCellPosition = sCellPosition & GetCellPosition(objExcel.ActiveCell)
 
-        '4.04 Gating error if record reach max limit(Now only for 255 max column) then loop will be continue till max column of excel
+        ' Gating error if record reach max limit(Now only for 255 max column) then loop will be continue till max column of excel
         objExcel.Range(sCellPosition).Name = mRangeName
 
         ' The array holds the heading rows first, then one row per data row, which matches the
@@ -144,12 +143,11 @@ Partial Public Class ExcelUtilityClass
             If bCO_ID = True Then
                 Select Case mReportLayout
                     Case 2, 3
-                        '3.00
                         For iStartCol = 0 To iNoOfColumn - 1
                             If iStartCol <> j - 1 Then
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                                 If aSpiltTemp.Length >= 2 Then
-                                    '3.00 Printing 2nd Caption name as field Name in files.
+                                    ' Printing 2nd Caption name as field Name in files.
                                     iMovediff = 1
                                     ' Only the second caption part is shown. A caption without a
                                     ' separator falls back to the grid header text.
@@ -161,7 +159,7 @@ Partial Public Class ExcelUtilityClass
                             End If
                         Next
                     Case 5, 6
-                        '3.00 Printing 1st Caption name as field Name in files.
+                        ' Printing 1st Caption name as field Name in files.
                         For iStartCol = 0 To iNoOfColumn - 1
                             If iStartCol <> j - 1 Then
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
@@ -189,17 +187,15 @@ Partial Public Class ExcelUtilityClass
                             End If
                         Next
                 End Select
-                '3.00-----------------------
             Else
-                '3.00 If CO_ID is at Begining then header space used by COID has to ignore.
+                ' If CO_ID is at Begining then header space used by COID has to ignore.
                 Select Case mReportLayout
                     Case 4, 6
-                        '3.00 Printing 2nd Caption name as field Name in files.
+                        ' Printing 2nd Caption name as field Name in files.
                         For iStartCol = 0 To iNoOfColumn - 1
                             If iStartCol <> j - 1 Then
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                                 If aSpiltTemp.Length >= 2 Then
-                                    '3.00 Printing 2nd Caption name as field Name in files.
                                     iMovediff = 1
                                     aTohead(0, SubQuery) = aSpiltTemp(iMovediff).ToString
                                 Else
@@ -209,7 +205,7 @@ Partial Public Class ExcelUtilityClass
                             End If
                         Next
                     Case 1, 3
-                        '3.00 Printing 1st Caption name as field Name in files.
+                        ' Printing 1st Caption name as field Name in files.
                         For iStartCol = 0 To iNoOfColumn - 1
                             If iStartCol <> j - 1 Then
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
@@ -235,7 +231,6 @@ Partial Public Class ExcelUtilityClass
                 End Select
             End If
         Else
-            '3.00 Surplus condition added.
             For iStartCol = 0 To iNoOfColumn - 1
                 If iStartCol <> j - 1 Then
                     aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
@@ -394,7 +389,7 @@ Partial Public Class ExcelUtilityClass
             End If
         End If
         objExcel.Range(mRangeName).Select()
-        '1.08 Macro functioni calling
+        ' Macro function calling
         Try
             If mMacroName.Length > 0 Then
                 ' Entries are separated by cFieldDelimeter. "Name(a,b)" becomes "Name a,b", and

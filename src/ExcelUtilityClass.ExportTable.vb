@@ -100,7 +100,6 @@ Partial Public Class ExcelUtilityClass
 
         mStartRowIndex = objExcel.ActiveCell.row
         mStartColIndex = objExcel.ActiveCell.column
-        'MODIFIED ON 18-Aug-2004
         If mComment.Length > 0 Then
             ' AddComment fails on a cell that already has a comment, so the old one is removed
             ' first.
