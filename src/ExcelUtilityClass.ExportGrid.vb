@@ -13,13 +13,13 @@ Partial Public Class ExcelUtilityClass
         Dim i As Integer = 0
         Dim sCellPosition As String
         Dim sTemp As String
-        Dim aTohead(,) As Object, k As Integer, j As Integer
-        Dim iLastCol As Integer, SubQuery As Integer, iStartCol As Integer
+        Dim aSheetData(,) As Object, k As Integer, j As Integer
+        Dim iLastCol As Integer, iSheetCol As Integer, iStartCol As Integer
         Dim vTemp As Object
-        Dim objDataReportEntities As Integer, objDataReportActiveCell As Object
-        Dim objDataRowData As Integer, iNoOfColumn As Integer
-        Dim aSpiltTemp As Array, iTempColCount As Integer, iStartRow1 As Integer, iMovediff As Integer
-        Dim aSplitMacro As Array, macCount As Integer, ay As Integer, aTempParaList As Array, z As Integer
+        Dim iStartRowIndex As Integer, objDataReportActiveCell As Object
+        Dim iStartColIndex As Integer, iNoOfColumn As Integer
+        Dim aSpiltTemp As Array, iHeadingRows As Integer, iRunEndCol As Integer, iMovediff As Integer
+        Dim aSplitMacro As Array, iSpacePos As Integer, ay As Integer, aTempParaList As Array, z As Integer
 
         objExcel.ScreenUpdating = True
 
@@ -73,18 +73,18 @@ Partial Public Class ExcelUtilityClass
         ' Selecting the named range makes its top-left cell active. That cell is the anchor for
         ' the heading rows, the range address and the merge offsets.
         objDataReportActiveCell = objExcel.ActiveCell
-        objDataReportEntities = objExcel.ActiveCell.row
-        objDataRowData = objExcel.ActiveCell.column
+        iStartRowIndex = objExcel.ActiveCell.row
+        iStartColIndex = objExcel.ActiveCell.column
         If mComment.Length > 0 Then
             Call objExcel.ActiveCell.ClearComments()
             Call objExcel.ActiveCell.AddComment(Text:=mComment)
         End If
-        iTempColCount = 1
+        iHeadingRows = 1
         For z = 0 To iColumns - 1
             If z <> j - 1 Then
                 aSpiltTemp = Split(dt.Columns(z).Caption.ToString, cMergeFieldSeparator)
-                If aSpiltTemp.Length > iTempColCount Then
-                    iTempColCount = aSpiltTemp.Length
+                If aSpiltTemp.Length > iHeadingRows Then
+                    iHeadingRows = aSpiltTemp.Length
                 End If
             End If
         Next
@@ -96,16 +96,16 @@ Partial Public Class ExcelUtilityClass
             If bCO_ID = True Then
                 Select Case mReportLayout
                     Case 2, 3, 5, 6
-                        iTempColCount -= 1
+                        iHeadingRows -= 1
                 End Select
             Else
                 Select Case mReportLayout
                     Case 1, 3, 4, 6
-                        iTempColCount -= 1
+                        iHeadingRows -= 1
                 End Select
             End If
         End If
-        objExcel.ActiveSheet.Rows(objDataReportEntities & ":" & objDataReportEntities + iTempColCount - 1).select()
+        objExcel.ActiveSheet.Rows(iStartRowIndex & ":" & iStartRowIndex + iHeadingRows - 1).select()
         With objExcel.Selection
             .VerticalAlignment = XlVAlign.xlVAlignCenter
             .WrapText = False
@@ -122,14 +122,14 @@ Partial Public Class ExcelUtilityClass
         ' The range width is capped at cMaxExcelColumnLimit. Example: anchor column 2, 10 source
         ' columns, one skipped: iLastCol = 10 + 1 - 1 = 10 and iNoOfColumn = 10 - 1 + 1 = 10. The
         ' array then has one column more than the named range, so its last column is not written.
-        If (iColumns - 1 + objDataRowData) - IIf(j > 0, 1, 0) > cMaxExcelColumnLimit Then
+        If (iColumns - 1 + iStartColIndex) - IIf(j > 0, 1, 0) > cMaxExcelColumnLimit Then
             iLastCol = cMaxExcelColumnLimit
         Else
-            iLastCol = iColumns + (objDataRowData - 1) - IIf(j > 0, 1, 0)
+            iLastCol = iColumns + (iStartColIndex - 1) - IIf(j > 0, 1, 0)
         End If
-        iNoOfColumn = iLastCol - (objDataRowData - 1) + IIf(j > 0, 1, 0)
+        iNoOfColumn = iLastCol - (iStartColIndex - 1) + IIf(j > 0, 1, 0)
         ' Getting the Last column and Row and Selecting the Last Cell and addding the Name of Excel range.
-        objExcel.Cells(iRows + iTempColCount + objDataReportEntities - 1, iLastCol).select()
+        objExcel.Cells(iRows + iHeadingRows + iStartRowIndex - 1, iLastCol).select()
         sCellPosition = sCellPosition & GetCellPosition(objExcel.ActiveCell)
 
         ' Gating error if record reach max limit(Now only for 255 max column) then loop will be continue till max column of excel
@@ -137,8 +137,8 @@ Partial Public Class ExcelUtilityClass
 
         ' The array holds the heading rows first, then one row per data row, which matches the
         ' named range's height.
-        ReDim aTohead(iRows + iTempColCount - 1, iNoOfColumn - 1)
-        SubQuery = 0
+        ReDim aSheetData(iRows + iHeadingRows - 1, iNoOfColumn - 1)
+        iSheetCol = 0
         If mCOID.Length > 0 Then
             If bCO_ID = True Then
                 Select Case mReportLayout
@@ -151,11 +151,11 @@ Partial Public Class ExcelUtilityClass
                                     iMovediff = 1
                                     ' Only the second caption part is shown. A caption without a
                                     ' separator falls back to the grid header text.
-                                    aTohead(0, SubQuery) = aSpiltTemp(iMovediff).ToString
+                                    aSheetData(0, iSheetCol) = aSpiltTemp(iMovediff).ToString
                                 Else
-                                    aTohead(0, SubQuery) = DataGridView1.Columns(iStartCol).HeaderCell.Value.ToString
+                                    aSheetData(0, iSheetCol) = DataGridView1.Columns(iStartCol).HeaderCell.Value.ToString
                                 End If
-                                SubQuery += 1
+                                iSheetCol += 1
                             End If
                         Next
                     Case 5, 6
@@ -165,11 +165,11 @@ Partial Public Class ExcelUtilityClass
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                                 If aSpiltTemp.Length >= 1 Then
                                     iMovediff = 0
-                                    aTohead(0, SubQuery) = aSpiltTemp(iMovediff).ToString
+                                    aSheetData(0, iSheetCol) = aSpiltTemp(iMovediff).ToString
                                 Else
-                                    aTohead(0, SubQuery) = dt.Columns(iStartCol).Caption.ToString
+                                    aSheetData(0, iSheetCol) = dt.Columns(iStartCol).Caption.ToString
                                 End If
-                                SubQuery += 1
+                                iSheetCol += 1
                             End If
                         Next
                     Case Else
@@ -178,12 +178,12 @@ Partial Public Class ExcelUtilityClass
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                                 For iMovediff = 0 To aSpiltTemp.Length - 1
                                     ' Caption parts are aligned to the bottom heading row. With
-                                    ' iTempColCount = 3, a caption with two parts fills rows 1 and
+                                    ' iHeadingRows = 3, a caption with two parts fills rows 1 and
                                     ' 2 and leaves row 0 empty. No caption can have more parts
-                                    ' than iTempColCount, because that value is their maximum.
-                                    aTohead(iMovediff - aSpiltTemp.Length + iTempColCount, SubQuery) = aSpiltTemp(iMovediff).ToString
+                                    ' than iHeadingRows, because that value is their maximum.
+                                    aSheetData(iMovediff - aSpiltTemp.Length + iHeadingRows, iSheetCol) = aSpiltTemp(iMovediff).ToString
                                 Next
-                                SubQuery += 1
+                                iSheetCol += 1
                             End If
                         Next
                 End Select
@@ -197,11 +197,11 @@ Partial Public Class ExcelUtilityClass
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                                 If aSpiltTemp.Length >= 2 Then
                                     iMovediff = 1
-                                    aTohead(0, SubQuery) = aSpiltTemp(iMovediff).ToString
+                                    aSheetData(0, iSheetCol) = aSpiltTemp(iMovediff).ToString
                                 Else
-                                    aTohead(0, SubQuery) = dt.Columns(iStartCol).Caption.ToString
+                                    aSheetData(0, iSheetCol) = dt.Columns(iStartCol).Caption.ToString
                                 End If
-                                SubQuery += 1
+                                iSheetCol += 1
                             End If
                         Next
                     Case 1, 3
@@ -211,11 +211,11 @@ Partial Public Class ExcelUtilityClass
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                                 If aSpiltTemp.Length >= 1 Then
                                     iMovediff = 0
-                                    aTohead(0, SubQuery) = aSpiltTemp(iMovediff).ToString
+                                    aSheetData(0, iSheetCol) = aSpiltTemp(iMovediff).ToString
                                 Else
-                                    aTohead(0, SubQuery) = dt.Columns(iStartCol).Caption.ToString
+                                    aSheetData(0, iSheetCol) = dt.Columns(iStartCol).Caption.ToString
                                 End If
-                                SubQuery += 1
+                                iSheetCol += 1
                             End If
                         Next
                     Case Else
@@ -223,9 +223,9 @@ Partial Public Class ExcelUtilityClass
                             If iStartCol <> j - 1 Then
                                 aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                                 For iMovediff = 0 To aSpiltTemp.Length - 1
-                                    aTohead(iMovediff - aSpiltTemp.Length + iTempColCount, SubQuery) = aSpiltTemp(iMovediff).ToString
+                                    aSheetData(iMovediff - aSpiltTemp.Length + iHeadingRows, iSheetCol) = aSpiltTemp(iMovediff).ToString
                                 Next
-                                SubQuery += 1
+                                iSheetCol += 1
                             End If
                         Next
                 End Select
@@ -235,15 +235,15 @@ Partial Public Class ExcelUtilityClass
                 If iStartCol <> j - 1 Then
                     aSpiltTemp = Split(dt.Columns(iStartCol).Caption.ToString, cMergeFieldSeparator)
                     For iMovediff = 0 To aSpiltTemp.Length - 1
-                        aTohead(iMovediff - aSpiltTemp.Length + iTempColCount, SubQuery) = aSpiltTemp(iMovediff).ToString
+                        aSheetData(iMovediff - aSpiltTemp.Length + iHeadingRows, iSheetCol) = aSpiltTemp(iMovediff).ToString
                     Next
-                    SubQuery += 1
+                    iSheetCol += 1
                 End If
             Next
         End If
 
         For k = 0 To iRows - 1
-            SubQuery = 0
+            iSheetCol = 0
             For iStartCol = 0 To iNoOfColumn - 1
                 If iStartCol <> j - 1 Then
                     If Not dt.Columns(iStartCol).DataType Is GetType(System.String) Then
@@ -254,42 +254,42 @@ Partial Public Class ExcelUtilityClass
                             ' up to five decimals and shows zero as "0". Dates and booleans go in
                             ' as they are. A DBNull value leaves the array element empty, so the
                             ' cell stays blank.
-                            aTohead(k + iTempColCount, SubQuery) = If(TypeOf dt.Rows(k).Item(iStartCol) Is Date Or TypeOf dt.Rows(k).Item(iStartCol) Is Boolean, dt.Rows(k).Item(iStartCol), Format(Val(dt.Rows(k).Item(iStartCol)), "###,###,###,###.#####;;0"))
+                            aSheetData(k + iHeadingRows, iSheetCol) = If(TypeOf dt.Rows(k).Item(iStartCol) Is Date Or TypeOf dt.Rows(k).Item(iStartCol) Is Boolean, dt.Rows(k).Item(iStartCol), Format(Val(dt.Rows(k).Item(iStartCol)), "###,###,###,###.#####;;0"))
                         End If
                     Else
                         If IsDBNull(dt.Rows(k).Item(iStartCol)) Then
                         ElseIf IsDate(dt.Rows(k).Item(iStartCol)) And Mid(dt.Rows(k).Item(iStartCol) & "", 5, 1) = "/" Then
-                            aTohead(k + iTempColCount, SubQuery) = dt.Rows(k).Item(iStartCol)
+                            aSheetData(k + iHeadingRows, iSheetCol) = dt.Rows(k).Item(iStartCol)
                         ElseIf IsNumeric(dt.Rows(k).Item(iStartCol)) Then
-                            aTohead(k + iTempColCount, SubQuery) = Format(CDbl(dt.Rows(k).Item(iStartCol)), "###,###,###,###.#####;;0")
+                            aSheetData(k + iHeadingRows, iSheetCol) = Format(CDbl(dt.Rows(k).Item(iStartCol)), "###,###,###,###.#####;;0")
 
                         Else
                             If IsDate(dt.Rows(k).Item(iStartCol) & "") Then
-                                aTohead(k + iTempColCount, SubQuery) = "'" & dt.Rows(k).Item(iStartCol)
+                                aSheetData(k + iHeadingRows, iSheetCol) = "'" & dt.Rows(k).Item(iStartCol)
                             Else
-                                aTohead(k + iTempColCount, SubQuery) = dt.Rows(k).Item(iStartCol) & ""
+                                aSheetData(k + iHeadingRows, iSheetCol) = dt.Rows(k).Item(iStartCol) & ""
                             End If
                         End If
                     End If
-                    SubQuery += 1
+                    iSheetCol += 1
                 End If
             Next
         Next
         ' A single bulk assignment writes headings and data together. The named range decides
         ' which part of the array appears.
-        objExcel.Range(mRangeName).Value = aTohead
+        objExcel.Range(mRangeName).Value = aSheetData
         objExcel.Range(mRangeName).Select()
         objExcel.Selection.Columns.Autofit()
         objExcel.Selection.AutoFormat(Format:=mFormatID, Number:=True, Font:=True, Alignment:=True, Border:=True, Pattern:=True, Width:=True)
         sTemp = ""
         i = 0
         If mMergerHeaderMode = True Then
-            If iTempColCount > 1 Then
+            If iHeadingRows > 1 Then
                 sTemp = ""
                 ' The named range leaves out the skipped column, so it is one column narrower
                 ' than iNoOfColumn counts.
                 Dim iLastMergeCol As Integer = iNoOfColumn - 1 - IIf(j > 0, 1, 0)
-                iStartRow1 = iLastMergeCol
+                iRunEndCol = iLastMergeCol
 
                 ' Walks the top heading row from right to left. A cell equal to the one on its
                 ' right is blanked. When the text changes, the run just passed is merged, and its
@@ -298,9 +298,9 @@ Partial Public Class ExcelUtilityClass
                 For iLastCol = iLastMergeCol To 0 Step -1
                     If Trim(objExcel.ActiveCell.Offset(i, iLastCol).Value) <> sTemp Then
                         If iLastCol < iLastMergeCol Then
-                            objExcel.ActiveCell.Offset(i, iStartRow1).Value = ""
+                            objExcel.ActiveCell.Offset(i, iRunEndCol).Value = ""
                             objExcel.ActiveCell.Offset(i, iLastCol + 1).Value = sTemp
-                            objExcel.Range(objExcel.ActiveCell.Offset(i, iLastCol + 1), objExcel.ActiveCell.Offset(i, iStartRow1)).Select()
+                            objExcel.Range(objExcel.ActiveCell.Offset(i, iLastCol + 1), objExcel.ActiveCell.Offset(i, iRunEndCol)).Select()
                             With objExcel.Selection
                                 .HorizontalAlignment = -4108
                                 .VerticalAlignment = XlVAlign.xlVAlignCenter
@@ -315,7 +315,7 @@ Partial Public Class ExcelUtilityClass
                             objDataReportActiveCell.select()
                         End If
                         sTemp = objExcel.ActiveCell.Offset(i, iLastCol).Value
-                        iStartRow1 = iLastCol
+                        iRunEndCol = iLastCol
                     Else
                         objExcel.ActiveCell.Offset(i, iLastCol).Value = ""
                     End If
@@ -325,11 +325,11 @@ Partial Public Class ExcelUtilityClass
                 ' and the old cell is blanked, so the value sits in the first cell of the merged
                 ' area. If the run starts and ends at column 0, nothing needs merging. When one
                 ' heading spans every column, that run is the whole row.
-                If iStartRow1 < iLastMergeCol Or sTemp <> "" Then
-                    If iStartRow1 <> 0 Then
+                If iRunEndCol < iLastMergeCol Or sTemp <> "" Then
+                    If iRunEndCol <> 0 Then
                         objExcel.ActiveCell.Offset(i, 0).value = sTemp
-                        objExcel.ActiveCell.Offset(i, iStartRow1).value = ""
-                        objExcel.Range(objExcel.ActiveCell.Offset(i, 0), objExcel.ActiveCell.Offset(i, iStartRow1)).Select()
+                        objExcel.ActiveCell.Offset(i, iRunEndCol).value = ""
+                        objExcel.Range(objExcel.ActiveCell.Offset(i, 0), objExcel.ActiveCell.Offset(i, iRunEndCol)).Select()
                         With objExcel.Selection
                             .HorizontalAlignment = -4108
                             .VerticalAlignment = XlVAlign.xlVAlignCenter
@@ -398,23 +398,23 @@ Partial Public Class ExcelUtilityClass
                 For i = 0 To aSplitMacro.Length - 1
                     aSplitMacro(i) = Replace(aSplitMacro(i), "(", " ")
                     aSplitMacro(i) = Replace(aSplitMacro(i), ")", "")
-                    macCount = InStr(Trim(aSplitMacro(i).ToString), " ")
-                    If macCount > 0 Then
-                        aTempParaList = Split(Mid(Trim(aSplitMacro(i).ToString), macCount + 1), ",")
+                    iSpacePos = InStr(Trim(aSplitMacro(i).ToString), " ")
+                    If iSpacePos > 0 Then
+                        aTempParaList = Split(Mid(Trim(aSplitMacro(i).ToString), iSpacePos + 1), ",")
                         ay = aTempParaList.Length - 1
                         ' ay is the parameter count minus one. An entry with more than five
                         ' parameters matches no case, so it does not run.
                         Select Case ay
                             Case 0
-                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""))
+                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, iSpacePos), Replace(aTempParaList(0), Chr(34), ""))
                             Case 1
-                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""))
+                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, iSpacePos), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""))
                             Case 2
-                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""), Replace(aTempParaList(2), Chr(34), ""))
+                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, iSpacePos), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""), Replace(aTempParaList(2), Chr(34), ""))
                             Case 3
-                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""), Replace(aTempParaList(2), Chr(34), ""), Replace(aTempParaList(3), Chr(34), ""))
+                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, iSpacePos), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""), Replace(aTempParaList(2), Chr(34), ""), Replace(aTempParaList(3), Chr(34), ""))
                             Case 4
-                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, macCount), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""), Replace(aTempParaList(2), Chr(34), ""), Replace(aTempParaList(3), Chr(34), ""), Replace(aTempParaList(4), Chr(34), ""))
+                                objExcel.Run(Mid(Trim(aSplitMacro(i).ToString), 1, iSpacePos), Replace(aTempParaList(0), Chr(34), ""), Replace(aTempParaList(1), Chr(34), ""), Replace(aTempParaList(2), Chr(34), ""), Replace(aTempParaList(3), Chr(34), ""), Replace(aTempParaList(4), Chr(34), ""))
                         End Select
                     Else
                         objExcel.Run(aSplitMacro(i).ToString)

@@ -29,7 +29,7 @@ Partial Public Class ExcelUtilityClass
         'mMacroName : Macro string that have to active after paste the data into Excel Worksheet
 
         Dim nRows As Integer = mMainTable.Rows.Count()
-        Dim mStartRow As Object
+        Dim mStartCell As Object
         Dim nColumns As Integer = mMainTable.Columns.Count()
         Dim tempArray As Array
 
@@ -94,7 +94,7 @@ Partial Public Class ExcelUtilityClass
             objExcel.range("A1").select
         End If
         ' Kept so the start cell can be reselected after later selections move the active cell.
-        mStartRow = objExcel.ActiveCell
+        mStartCell = objExcel.ActiveCell
         Dim mStartRowIndex As Integer
         Dim mStartColIndex As Integer
 
@@ -149,21 +149,21 @@ Partial Public Class ExcelUtilityClass
             .MergeCells = False
         End With
         ' GetCellPosition reads the active cell, which the row selection above moved.
-        mStartRow.SELECT()
+        mStartCell.SELECT()
 
         'Select the range start from current active cell
         Dim cellAddress As String = GetCellPosition(objExcel.ActiveCell()) & ":"
-        Dim mRangeRowCount As Integer
-        Dim mRangeColCount As Integer
-        ' mRangeColCount is the absolute sheet column of the right edge, capped at
-        ' cMaxExcelColumnLimit. mRangeRowCount is the number of table columns read, and it
+        Dim mNoOfColumns As Integer
+        Dim mLastColIndex As Integer
+        ' mLastColIndex is the absolute sheet column of the right edge, capped at
+        ' cMaxExcelColumnLimit. mNoOfColumns is the number of table columns read, and it
         ' includes the skipped column. Example: start column 3, 5 table columns and one skipped
-        ' column give a right edge of 5 + 2 - 1 = 6 and mRangeRowCount = 6 - 2 + 1 = 5.
+        ' column give a right edge of 5 + 2 - 1 = 6 and mNoOfColumns = 6 - 2 + 1 = 5.
         If (nColumns - 1) + mStartColIndex - IIf(nHeaderOffset > 0, 1, 0) > cMaxExcelColumnLimit Then
-            mRangeColCount = cMaxExcelColumnLimit
-        Else : mRangeColCount = nColumns + (mStartColIndex - 1) - IIf(nHeaderOffset > 0, 1, 0)
+            mLastColIndex = cMaxExcelColumnLimit
+        Else : mLastColIndex = nColumns + (mStartColIndex - 1) - IIf(nHeaderOffset > 0, 1, 0)
         End If
-        mRangeRowCount = mRangeColCount - (mStartColIndex - 1) + IIf(nHeaderOffset > 0, 1, 0)
+        mNoOfColumns = mLastColIndex - (mStartColIndex - 1) + IIf(nHeaderOffset > 0, 1, 0)
 
         If nRows > cMaxExcelRowLimit Then
             nRows = cMaxExcelRowLimit
@@ -171,7 +171,7 @@ Partial Public Class ExcelUtilityClass
 
         ' Bottom-right corner: start row + heading rows + data rows - 1. For example, row 5 with 2
         ' heading rows and 10 data rows gives row 16.
-        objExcel.Cells(nRows + nColMergeFields + mStartRowIndex - 1, mRangeColCount).select
+        objExcel.Cells(nRows + nColMergeFields + mStartRowIndex - 1, mLastColIndex).select
 
         cellAddress = cellAddress & GetCellPosition(objExcel.ActiveCell)
 
@@ -180,7 +180,7 @@ Partial Public Class ExcelUtilityClass
         objExcel.range(cellAddress).Name = mRangeName
 
         'Generate data matrix
-        Dim mMainData(nRows + nColMergeFields - 1, mRangeRowCount - 1) As Object
+        Dim mMainData(nRows + nColMergeFields - 1, mNoOfColumns - 1) As Object
 
         Dim c As Integer
         Dim d As Integer
@@ -194,7 +194,7 @@ Partial Public Class ExcelUtilityClass
                     Case 2, 3
                         'Check merge fields value
                         'If found populate data table into excel based on merge fields sequence
-                        For c = 0 To mRangeRowCount - 1
+                        For c = 0 To mNoOfColumns - 1
                             ' c walks table columns and m walks sheet columns; once the skipped
                             ' column is passed, m stays one behind c.
                             If Not c = nHeaderOffset - 1 Then
@@ -213,7 +213,7 @@ Partial Public Class ExcelUtilityClass
                     Case 5, 6
                         'Check merge fields value
                         'If found populate data table into excel based on merge fields sequence
-                        For c = 0 To mRangeRowCount - 1
+                        For c = 0 To mNoOfColumns - 1
                             If Not c = nHeaderOffset - 1 Then
                                 tempArray = Split(mMainTable.Columns.Item(c).ColumnName, cMergeFieldSeparator)
                                 If tempArray.Length >= 1 Then
@@ -226,7 +226,7 @@ Partial Public Class ExcelUtilityClass
                             End If
                         Next
                     Case 4
-                        For c = 0 To mRangeRowCount - 1
+                        For c = 0 To mNoOfColumns - 1
                             If Not c = nHeaderOffset - 1 Then
                                 tempArray = Split(mMainTable.Columns.Item(c).ColumnName, cMergeFieldSeparator)
                                 For d = 0 To tempArray.Length - 1
@@ -240,7 +240,7 @@ Partial Public Class ExcelUtilityClass
                             End If
                         Next
                     Case Else
-                        For c = 0 To mRangeRowCount - 1
+                        For c = 0 To mNoOfColumns - 1
                             If Not c = nHeaderOffset - 1 Then
                                 tempArray = Split(mMainTable.Columns.Item(c).ColumnName, cMergeFieldSeparator)
                                 For d = 0 To tempArray.Length - 1
@@ -257,7 +257,7 @@ Partial Public Class ExcelUtilityClass
                     Case 4, 6
                         'Check merge fields value
                         'If found populate data table into excel based on merge fields sequence
-                        For c = 0 To mRangeRowCount - 1
+                        For c = 0 To mNoOfColumns - 1
                             If Not c = nHeaderOffset - 1 Then
                                 tempArray = Split(mMainTable.Columns.Item(c).ColumnName, cMergeFieldSeparator)
                                 If tempArray.Length >= 2 Then
@@ -274,7 +274,7 @@ Partial Public Class ExcelUtilityClass
                     Case 1, 3
                         'Check merge fields value
                         'If found populate data table into excel based on merge fields sequence
-                        For c = 0 To mRangeRowCount - 1
+                        For c = 0 To mNoOfColumns - 1
                             If Not c = nHeaderOffset - 1 Then
                                 tempArray = Split(mMainTable.Columns.Item(c).ColumnName, cMergeFieldSeparator)
                                 If tempArray.Length >= 1 Then
@@ -287,7 +287,7 @@ Partial Public Class ExcelUtilityClass
                             End If
                         Next
                     Case Else
-                        For c = 0 To mRangeRowCount - 1
+                        For c = 0 To mNoOfColumns - 1
                             If Not c = nHeaderOffset - 1 Then
                                 tempArray = Split(mMainTable.Columns.Item(c).ColumnName, cMergeFieldSeparator)
                                 For d = 0 To tempArray.Length - 1
@@ -299,7 +299,7 @@ Partial Public Class ExcelUtilityClass
                 End Select
             End If
         Else
-            For c = 0 To mRangeRowCount - 1
+            For c = 0 To mNoOfColumns - 1
                 If Not c = nHeaderOffset - 1 Then
                     tempArray = Split(mMainTable.Columns.Item(c).ColumnName, cMergeFieldSeparator)
                     For d = 0 To tempArray.Length - 1
@@ -315,7 +315,7 @@ Partial Public Class ExcelUtilityClass
         Dim r As Integer
         For r = 0 To nRows - 1
             m = 0
-            For c = 0 To mRangeRowCount - 1
+            For c = 0 To mNoOfColumns - 1
                 If Not c = nHeaderOffset - 1 Then
                     'Check field data type not equal to the string field add the value directly into excel sheet
                     'is else the value will be format same as the string field then add the value into excel worksheet
@@ -366,17 +366,17 @@ Partial Public Class ExcelUtilityClass
             'max is the row select range : 3 row ->nColMergeFields
             If nColMergeFields > 1 Then
                 mTmpHeader = ""
-                Dim row_end As Integer
+                Dim mRunEnd As Integer
                 ' The sheet block leaves out the skipped column, so it is one column narrower
-                ' than mRangeRowCount counts.
-                Dim mLastColumn As Integer = mRangeRowCount - 1 - IIf(nHeaderOffset > 0, 1, 0)
-                row_end = mLastColumn
+                ' than mNoOfColumns counts.
+                Dim mLastColumn As Integer = mNoOfColumns - 1 - IIf(nHeaderOffset > 0, 1, 0)
+                mRunEnd = mLastColumn
                 Dim column As Integer
 
-                ' Scans heading row 0 from right to left. row_end is the rightmost column of the
+                ' Scans heading row 0 from right to left. mRunEnd is the rightmost column of the
                 ' run being collected. When a new value appears, the run to its right (column + 1
-                ' to row_end) is merged, and its repeated texts have already been blanked. Its
-                ' text sits at row_end, so it is moved to column + 1 first, because a merged cell
+                ' to mRunEnd) is merged, and its repeated texts have already been blanked. Its
+                ' text sits at mRunEnd, so it is moved to column + 1 first, because a merged cell
                 ' shows only its top-left value. For A A B B B, columns 2-4 are merged inside the
                 ' loop and columns 0-1 after it. Blank cells at the right end equal the empty
                 ' starting mTmpHeader, so they join the run to their left.
@@ -384,9 +384,9 @@ Partial Public Class ExcelUtilityClass
                     If Trim(objExcel.ActiveCell.Offset(row, column).Value) <> mTmpHeader Then
                         ''Call merge filed of columns
                         If column < mLastColumn Then
-                            objExcel.ActiveCell.Offset(row, row_end).value = ""
+                            objExcel.ActiveCell.Offset(row, mRunEnd).value = ""
                             objExcel.ActiveCell.Offset(row, column + 1).value = mTmpHeader
-                            objExcel.Range(objExcel.ActiveCell.Offset(row, column + 1), objExcel.ActiveCell.Offset(row, row_end)).Select()
+                            objExcel.Range(objExcel.ActiveCell.Offset(row, column + 1), objExcel.ActiveCell.Offset(row, mRunEnd)).Select()
                             With objExcel.Selection
                                 .HorizontalAlignment = -4108
                                 .VerticalAlignment = XlVAlign.xlVAlignCenter
@@ -401,25 +401,25 @@ Partial Public Class ExcelUtilityClass
                             ' Offsets are relative to the active cell, and selecting the block
                             ' moved it, so the start cell must be reselected before the next
                             ' Offset.
-                            mStartRow.select()
+                            mStartCell.select()
 
                         End If
                         mTmpHeader = objExcel.ActiveCell.Offset(row, column).Value
-                        row_end = column
+                        mRunEnd = column
                     Else
                         objExcel.ActiveCell.Offset(row, column).Value = ""
                     End If
                 Next
-                ' After the loop, the leftmost run spans columns 0 to row_end, and row_end = 0
-                ' means a single cell that needs no merge. Its text sits at row_end, so it is
+                ' After the loop, the leftmost run spans columns 0 to mRunEnd, and mRunEnd = 0
+                ' means a single cell that needs no merge. Its text sits at mRunEnd, so it is
                 ' moved to column 0 first, because a merged cell shows only its top-left value.
                 ' When one heading spans every column, that run is the whole row.
-                If row_end < mLastColumn Or mTmpHeader <> "" Then
-                    If row_end <> 0 Then
+                If mRunEnd < mLastColumn Or mTmpHeader <> "" Then
+                    If mRunEnd <> 0 Then
                         '' if row of postion is 0 then ignor 
                         objExcel.ActiveCell.Offset(row, 0).value = mTmpHeader
-                        objExcel.ActiveCell.Offset(row, row_end).value = ""
-                        objExcel.Range(objExcel.ActiveCell.Offset(row, 0), objExcel.ActiveCell.Offset(row, row_end)).Select()
+                        objExcel.ActiveCell.Offset(row, mRunEnd).value = ""
+                        objExcel.Range(objExcel.ActiveCell.Offset(row, 0), objExcel.ActiveCell.Offset(row, mRunEnd)).Select()
                         With objExcel.Selection
                             .HorizontalAlignment = -4108
                             .VerticalAlignment = XlVAlign.xlVAlignCenter
@@ -488,7 +488,7 @@ Partial Public Class ExcelUtilityClass
             If mMacroName.Length > 0 Then
                 Dim mMacroArray As Array = Split(mMacroName, cFieldDelimeter)
                 Dim n As Integer
-                Dim mStartLine As Integer
+                Dim mSpacePos As Integer
                 Dim mParameterArray As Array
 
                 ' An entry like Name(a,b) becomes "Name a,b". The name is the text before the
@@ -498,21 +498,21 @@ Partial Public Class ExcelUtilityClass
                 For n = 0 To mMacroArray.Length - 1
                     mMacroArray(n) = Replace(mMacroArray(n), "(", " ")
                     mMacroArray(n) = Replace(mMacroArray(n), ")", "")
-                    mStartLine = InStr(Trim(mMacroArray(n).ToString), " ")
-                    If mStartLine > 0 Then
-                        mParameterArray = Split(Mid(Trim(mMacroArray(n).ToString), mStartLine + 1), ",")
+                    mSpacePos = InStr(Trim(mMacroArray(n).ToString), " ")
+                    If mSpacePos > 0 Then
+                        mParameterArray = Split(Mid(Trim(mMacroArray(n).ToString), mSpacePos + 1), ",")
 
                         Select Case mParameterArray.Length - 1
                             Case 0
-                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mStartLine), Replace(mParameterArray(0), """", ""))
+                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mSpacePos), Replace(mParameterArray(0), """", ""))
                             Case 1
-                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mStartLine), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""))
+                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mSpacePos), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""))
                             Case 2
-                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mStartLine), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""), Replace(mParameterArray(2), """", ""))
+                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mSpacePos), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""), Replace(mParameterArray(2), """", ""))
                             Case 3
-                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mStartLine), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""), Replace(mParameterArray(2), """", ""), Replace(mParameterArray(3), """", ""))
+                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mSpacePos), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""), Replace(mParameterArray(2), """", ""), Replace(mParameterArray(3), """", ""))
                             Case 4
-                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mStartLine), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""), Replace(mParameterArray(2), """", ""), Replace(mParameterArray(3), """", ""), Replace(mParameterArray(4), """", ""))
+                                objExcel.run(Mid(Trim(mMacroArray(n).ToString), 1, mSpacePos), Replace(mParameterArray(0), """", ""), Replace(mParameterArray(1), """", ""), Replace(mParameterArray(2), """", ""), Replace(mParameterArray(3), """", ""), Replace(mParameterArray(4), """", ""))
                         End Select
                     Else
                         objExcel.run(mMacroArray(n).ToString)
