@@ -13,14 +13,14 @@ Partial Public Class ExcelUtilityClass
         Dim i As Integer
         Dim CompanyID As String
 
-        Dim CID As String
+        Dim CompanyName As String
         Dim NewCID As String
-        Dim CName As String
+        Dim CompanyIDName As String
         Dim NewCName As String
         CompanyID = ""
-        CID = ""
+        CompanyName = ""
         NewCID = ""
-        CName = ""
+        CompanyIDName = ""
         NewCName = ""
 
         Dim lPos As Integer
@@ -71,12 +71,12 @@ Partial Public Class ExcelUtilityClass
 
                 If lPos <= 0 Then
                     CompanyID = ShtVal & ","
-                    CID = ","
+                    CompanyName = ","
                 Else
                     CompanyID = Replace(Trim(Mid(ShtVal, 1, lPos - 1)), ",", "") & ","
-                    CID = Replace(Trim(Mid(ShtVal, lPos + 1)), ",", "") & ","
+                    CompanyName = Replace(Trim(Mid(ShtVal, lPos + 1)), ",", "") & ","
                 End If
-                CName = If(lPos <= 0, CompanyID, Mid(CompanyID, 1, CompanyID.Length - 1) & " " & CID)
+                CompanyIDName = If(lPos <= 0, CompanyID, Mid(CompanyID, 1, CompanyID.Length - 1) & " " & CompanyName)
             Else
                 Dim CellValue As String
                 i = 1
@@ -104,13 +104,13 @@ Partial Public Class ExcelUtilityClass
                             CompanyID = CompanyID & NewCID
 
                             If NewCName.Length > 0 Then
-                                CName = CName & Mid(NewCID, 1, NewCID.Length - 1) & " " & NewCName
+                                CompanyIDName = CompanyIDName & Mid(NewCID, 1, NewCID.Length - 1) & " " & NewCName
                                 ' A cell without a name still adds an empty slot here, keeping one
                                 ' name per collected identifier.
-                                CID = CID & NewCName
+                                CompanyName = CompanyName & NewCName
                             Else
-                                CName = CName & Mid(NewCID, 1, NewCID.Length - 1) & ","
-                                CID = CID & ","
+                                CompanyIDName = CompanyIDName & Mid(NewCID, 1, NewCID.Length - 1) & ","
+                                CompanyName = CompanyName & ","
                             End If
                         End If
                     Else    ' There is no more CompanyID defined in spreadshet
@@ -135,12 +135,12 @@ Partial Public Class ExcelUtilityClass
 
                 If lPos <= 0 Then
                     CompanyID = ShtVal & ","
-                    CID = ","
+                    CompanyName = ","
                 Else
                     CompanyID = Replace(Trim(Mid(ShtVal, 1, lPos - 1)), ",", "") & ","
-                    CID = Replace(Trim(Mid(ShtVal, lPos + 1)), ",", "") & ","
+                    CompanyName = Replace(Trim(Mid(ShtVal, lPos + 1)), ",", "") & ","
                 End If
-                CName = If(lPos <= 0, CompanyID, Mid(CompanyID, 1, CompanyID.Length - 1) & " " & CID)
+                CompanyIDName = If(lPos <= 0, CompanyID, Mid(CompanyID, 1, CompanyID.Length - 1) & " " & CompanyName)
             Else
                 Dim CellValue As String
                 i = 1
@@ -163,11 +163,11 @@ Partial Public Class ExcelUtilityClass
                             CompanyID = CompanyID & NewCID
 
                             If NewCName.Length > 0 Then
-                                CName = CName & Mid(NewCID, 1, NewCID.Length - 1) & " " & NewCName
-                                CID = CID & NewCName
+                                CompanyIDName = CompanyIDName & Mid(NewCID, 1, NewCID.Length - 1) & " " & NewCName
+                                CompanyName = CompanyName & NewCName
                             Else
-                                CName = CName & Mid(NewCID, 1, NewCID.Length - 1) & ","
-                                CID = CID & ","
+                                CompanyIDName = CompanyIDName & Mid(NewCID, 1, NewCID.Length - 1) & ","
+                                CompanyName = CompanyName & ","
                             End If
                         End If
                     Else    ' There is no more CompanyID defined in spreadshet
@@ -182,7 +182,7 @@ Partial Public Class ExcelUtilityClass
 
         ' The result is identifiers, then identifier-name entries, then names, joined by
         ' cCOID_Delimeter. Each list ends with a trailing comma.
-        CompanyID = CompanyID & cCOID_Delimeter & CName & cCOID_Delimeter & CID
+        CompanyID = CompanyID & cCOID_Delimeter & CompanyIDName & cCOID_Delimeter & CompanyName
         GetCompanyID = CompanyID
     End Function
 

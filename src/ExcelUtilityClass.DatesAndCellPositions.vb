@@ -23,10 +23,8 @@ Partial Public Class ExcelUtilityClass
         ' Selecting the range makes its top-left cell active, and every later Offset and address
         ' is measured from that cell.
         objExcel.Range(mRangeName).Select()
-        Call GetDateStartPosition(mReportLayoutID, bSingleCompanyID, mDateEXPositionColumn, mDateEXPositionRow, bDateEXSameRow)
-        ' Offset takes rows first, so the value returned into mDateEXPositionColumn moves the cell
-        ' down and mDateEXPositionRow moves it across.
-        objExcel.ActiveCell.Offset(mDateEXPositionColumn, mDateEXPositionRow).select()
+        Call GetDateStartPosition(mReportLayoutID, bSingleCompanyID, mDateEXPositionRow, mDateEXPositionColumn, bDateEXSameRow)
+        objExcel.ActiveCell.Offset(mDateEXPositionRow, mDateEXPositionColumn).select()
         mActRow = objExcel.ActiveCell.Row
         mActCol = objExcel.ActiveCell.Column
         If bDateEXSameRow = False Then
@@ -140,12 +138,11 @@ Partial Public Class ExcelUtilityClass
 
     Public Function CheckCellPosition(ByVal mCellString As String, ByVal mRowCount As Integer, ByVal mColumnCount As Integer) As Boolean
         Dim mRow, mColumn As Integer
-        If GetCellPositionByName(mCellString, mColumn, mRow) = False Then Return False
-        ' The value written into mColumn is tested against rows. With the active cell at row 5,
-        ' column 3, two rows and three columns cover rows 5–6 and columns 3–5. A cell inside that
-        ' block gives False.
-        If (mColumn >= objExcel.ActiveCell.row) And (mColumn <= objExcel.ActiveCell.row + mRowCount - 1) _
-            And (mRow >= objExcel.ActiveCell.column) And (mRow <= objExcel.ActiveCell.column + mColumnCount - 1) Then
+        If GetCellPositionByName(mCellString, mRow, mColumn) = False Then Return False
+        ' With the active cell at row 5, column 3, two rows and three columns cover rows 5–6 and
+        ' columns 3–5. A cell inside that block gives False.
+        If (mRow >= objExcel.ActiveCell.row) And (mRow <= objExcel.ActiveCell.row + mRowCount - 1) _
+            And (mColumn >= objExcel.ActiveCell.column) And (mColumn <= objExcel.ActiveCell.column + mColumnCount - 1) Then
             Return False
         End If
         Return True

@@ -15,7 +15,7 @@ Partial Public Class ExcelUtilityClass
 
         Dim i As Integer
         Dim mDateString As String = ""
-        Dim mRow As Integer
+        Dim mLastUsedColumn As Integer
         Dim v As Object
 
         Dim mColumn As Integer
@@ -23,7 +23,7 @@ Partial Public Class ExcelUtilityClass
 
         Dim c As Object
 
-        Dim mRow2 As Integer
+        Dim mLastUsedRow As Integer
 
         Dim t As Object
 
@@ -69,14 +69,13 @@ Partial Public Class ExcelUtilityClass
 
                     '列範囲の最後のデータがある行
                     c = .SpecialCells(11)
-                    ' SpecialCells(11) is the last used cell of the sheet. mRow takes its column
-                    ' number, not its row.
-                    mRow = c.Column
+                    ' SpecialCells(11) is the last used cell of the sheet.
+                    mLastUsedColumn = c.Column
                 End With
 
                 '検索するコレクションを決めて
 
-                objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(1, mRow - objExcel.activecell.column).address(True, True)).select()
+                objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(1, mLastUsedColumn - objExcel.activecell.column).address(True, True)).select()
                 '選択範囲の値を調べる
                 v = objExcel.Selection.value
 
@@ -175,13 +174,13 @@ Partial Public Class ExcelUtilityClass
 
                 '列範囲の最後のデータがある行
                 c = .SpecialCells(11)
-                mRow2 = c.Row
+                mLastUsedRow = c.Row
             End With
 
             '検索するコレクションを決めて
             ' Selects a two-column block from the active cell down to the last used row of the
             ' sheet.
-            objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(mRow2 - objExcel.activecell.row, 1).address(True, True)).select()
+            objExcel.range(objExcel.ActiveCell.address(True, True) & ":" & objExcel.ActiveCell.Offset(mLastUsedRow - objExcel.activecell.row, 1).address(True, True)).select()
             objExcel.screenUpdating = True
             '選択範囲の値を調べる
 
