@@ -164,7 +164,7 @@ Public Class ClassExcel03RefreshString
     ''' Nothing, the fields from an earlier call or assignment are reused.
     ''' </summary>
     Public Function WriteExcel(ByRef eMainTable As DataTable, Optional ByRef eField() As ClassExcel03RefreshString.ClassEField = Nothing) As Boolean
-        Dim eFailed As Boolean = False
+        Dim eSucceeded As Boolean = False
         ' Read before any check, so the export uses the mode from the last eCOID assignment. It is
         ' True when eCOID was never set.
         Dim eLockBool As Boolean = yfCOIDBoolean
@@ -229,12 +229,12 @@ Public Class ClassExcel03RefreshString
                 eObj.ExportToExcel(eMainTable, "", "", Trim(eMacroName), eReportLayout, eLockBool)
             End If
 
-            eFailed = True
+            eSucceeded = True
         Finally
             eObj.Close()
         End Try
         eObj = Nothing
-        WriteExcel = eFailed
+        WriteExcel = eSucceeded
     End Function
 
     Public Function GetRefreshString() As String
@@ -369,12 +369,12 @@ Public Class ClassExcel03RefreshString
     End Function
 
     Public Function GenerateQueryStringSet(ByVal mFieldArray() As String) As String
-        Dim SearchStirng As String = ""
+        Dim SearchString As String = ""
         Dim Count As Integer
         For Count = 0 To mFieldArray.Length - 1
-            SearchStirng &= mFieldArray(Count).ToString() & IIf(Count = mFieldArray.Length - 1, "", "@@@")
+            SearchString &= mFieldArray(Count).ToString() & IIf(Count = mFieldArray.Length - 1, "", "@@@")
         Next
-        Return (SearchStirng)
+        Return (SearchString)
     End Function
 
     Public Function eCreateTable(ByVal mNoOfKey As Integer, ByVal objArr() As ClassEField) As DataTable

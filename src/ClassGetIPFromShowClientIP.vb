@@ -151,7 +151,7 @@ Public Class ClassGetIPFromShowClientIP
                 isneedntlmauth = True
                 ' Jumping here skips recording the first failure, so only the outcome of the retry
                 ' is reported.
-                GoTo AAA
+                GoTo RetryWithNtlm
             End If
             myStringBuilder.AppendLine(ex.Message) '回傳連線有問題 (10060:WebSvr), 回傳(0:Proxy) 
             myStringBuilder.AppendLine(objShowClientIP.RequestUri.AbsoluteUri)
@@ -185,7 +185,7 @@ Public Class ClassGetIPFromShowClientIP
                 End If
             End If
         End Try
-AAA:
+RetryWithNtlm:
         If isneedntlmauth Then '需輸入id,pwd(ntlm authentication)
             Try
                 ' A new request is needed because the failed one cannot be reused. This one keeps

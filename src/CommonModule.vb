@@ -4,11 +4,11 @@ Public Class CommonModule
     ''' Returns column index 1 of each row as text. A table with no rows yields an empty array.
     ''' </summary>
     Public Shared Function GetDatatableAsArray(ByVal mTable As DataTable) As String()
-        Dim mHadGetFileName(mTable.Rows.Count - 1) As String
+        Dim mFileNames(mTable.Rows.Count - 1) As String
         For nLoop As Integer = 0 To mTable.Rows.Count - 1
-            mHadGetFileName(nLoop) = mTable.Rows(nLoop).Item(1).ToString
+            mFileNames(nLoop) = mTable.Rows(nLoop).Item(1).ToString
         Next
-        Return mHadGetFileName
+        Return mFileNames
     End Function
 
     ''' <summary>

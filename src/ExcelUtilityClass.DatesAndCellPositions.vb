@@ -153,12 +153,12 @@ Partial Public Class ExcelUtilityClass
     End Sub
 
     Public Function GetMaxColumnNumber() As Integer
-        Dim mmsOfficeVersionNo As Integer
+        Dim mDotPosition As Integer
         Dim mmsOfficeVersion As String
         mmsOfficeVersion = objExcel.version
-        mmsOfficeVersionNo = InStr(mmsOfficeVersion, ".")
-        If mmsOfficeVersionNo > 0 Then
-            mmsOfficeVersion = Mid(mmsOfficeVersion, 1, mmsOfficeVersionNo - 1)
+        mDotPosition = InStr(mmsOfficeVersion, ".")
+        If mDotPosition > 0 Then
+            mmsOfficeVersion = Mid(mmsOfficeVersion, 1, mDotPosition - 1)
         End If
         ' Major versions below 12 get the 256-column limit.
         If mmsOfficeVersion < 12 Then

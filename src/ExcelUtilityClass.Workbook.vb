@@ -104,9 +104,9 @@ Partial Public Class ExcelUtilityClass
          Dim mRangeName As String = mRange.Name
          ' Sheet-scoped names come back as "Sheet!Name", so the sheet part is cut off before the
          ' prefix test.
-         Dim poshh As Integer = InStr(mRangeName, "!", CompareMethod.Text)
-         If poshh > 0 Then
-            mRangeName = Mid(mRangeName, poshh + 1)
+         Dim mSheetMarkPos As Integer = InStr(mRangeName, "!", CompareMethod.Text)
+         If mSheetMarkPos > 0 Then
+            mRangeName = Mid(mRangeName, mSheetMarkPos + 1)
          End If
 
          ' Text comparison ignores case, and the prefix may appear anywhere in the name.
@@ -127,7 +127,7 @@ Partial Public Class ExcelUtilityClass
    ''' 獲取當前工作表中定義好的Range清單，并返回一個Range數组數據
    ''' </summary>
    Public Function GetRanges() As String()
-      Dim ranges1() As String
+      Dim mRangeNames() As String
       If ExcelModule.objExcel.ActiveWorkbook Is Nothing Then
          Return Nothing
       End If
@@ -135,23 +135,23 @@ Partial Public Class ExcelUtilityClass
          Dim i As Integer = 0
          ' Each sheet name is wrapped in ## markers so that only whole names match, and workbook
          ' names equal to a sheet name are left out.
-         Dim exciststring As String = "^^^^^"
+         Dim mSheetNameList As String = "^^^^^"
 
          For Each ss As Object In ExcelModule.objExcel.ActiveWorkbook.sheets
 
-            exciststring = exciststring & ("##" & ss.name & "##")
+            mSheetNameList = mSheetNameList & ("##" & ss.name & "##")
          Next
 
          For Each mRange As Object In ExcelModule.objExcel.ActiveWorkbook.Names
 
-            If InStr(exciststring, "##" & mRange.Name & "##") <= 0 Then
-               ReDim Preserve ranges1(i)
-               ranges1(i) = mRange.Name
+            If InStr(mSheetNameList, "##" & mRange.Name & "##") <= 0 Then
+               ReDim Preserve mRangeNames(i)
+               mRangeNames(i) = mRange.Name
                i = i + 1
             End If
          Next
          ' This is Nothing, not an empty array, when every name was left out.
-         Return ranges1
+         Return mRangeNames
       Else
          Return Nothing
       End If
