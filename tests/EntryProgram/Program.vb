@@ -1,7 +1,7 @@
 Imports MyCommonLibrary
 
-' The entry program that the tests run with mono: the jobs that read the entry assembly need one.
-' It calls the job named by its first argument and prints the results, one a line.
+' The entry program that the tests run with mono: the classes that read the entry assembly need one.
+' It runs the case named by its first argument and prints the results, one a line.
 Module Program
     Sub Main(ByVal args As String())
         Select Case args(0)
